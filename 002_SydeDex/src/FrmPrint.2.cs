@@ -7,6 +7,7 @@ using System.Drawing.Printing;
 using PickBoxTest;
 using System.Drawing.Drawing2D;
 using ThoughtWorks.QRCode.Codec;
+using DentalLibrary;
 namespace SydeDex
 {
     public partial class FrmPrint : Form

@@ -36,7 +36,7 @@ namespace SydeDex
             {
                 return;
             }
-            this.panel.Controls.Clear();
+            panel.Controls.Clear();
             this.cmb_bl.SelectedIndex = 0;
             this.txb_zz.Text = "无";
             // getMbid looks up txb_mbName, so the name must be copied before the call.
@@ -92,7 +92,7 @@ namespace SydeDex
                 }
             }
             clos(rd);
-            string zz = "select zzname from v_mbzz where mbid='" + this.mbid + "'";
+            string zz = "select zzname from v_mbzz where mbid='" + mbid + "'";
             SqlDataReader zzrd = CLsql.gettable(zz);
             // Items, QR settings and product options load only when the template has a row in
             // v_mbzz. Without one the panel stays empty.
@@ -107,7 +107,7 @@ namespace SydeDex
                 DataSet ds = new DataSet();
                 string xm = "select xmid,ztid,size,underline,x,y,bold,xmname,XMSIZEH,XMSIZEW,othername,";
                 xm += " isnull(isnewline,0) isnewline,Isnull(timeLX,'') timeLX ";
-                xm += " from v_mbxm where mbid='" + this.mbid + "' order by xmid";
+                xm += " from v_mbxm where mbid='" + mbid + "' order by xmid";
                 ds = CLsql.getDataSet(xm, "v_mbxm");
                 int num = ds.Tables[0].Rows.Count;
                 // 13 must equal the column count of the query above. The indexes are 0 xmid, 1
@@ -131,7 +131,7 @@ namespace SydeDex
                     // lines must follow it. If there is no QR row they keep earlier values.
                     this.cboSize.SelectedItem = this.ERsize.ToString();
                     this.cboVersion.SelectedItem = this.version.ToString();
-                    xm = "select isnull(ProductSet,0) productset ,isnull(LastYearKind,10) lastyearkind  from tb_mb where mbid=" + this.mbid;
+                    xm = "select isnull(ProductSet,0) productset ,isnull(LastYearKind,10) lastyearkind  from tb_mb where mbid=" + mbid;
                     zzrd = CLsql.gettable(xm);
                     if (zzrd.HasRows)
                     {
@@ -244,7 +244,7 @@ namespace SydeDex
                 // Result [0] becomes Left and [1] becomes Top.
                 h = Convert.ToSingle(style[i][4]);
                 w = Convert.ToSingle(style[i][5]);
-                double[] xy = this.WidthAndHeight(1);
+                double[] xy = WidthAndHeight(1);
                 lb[i].Location = new System.Drawing.Point(Convert.ToInt32(xy[0]), Convert.ToInt32(xy[1]));
                 lb[i].AccessibleName = style[i][10];
                 // Format is newline flag, then date flag, then time format. With isnewline 0 and
@@ -271,14 +271,14 @@ namespace SydeDex
                     h = Convert.ToSingle(style[i][8]);
                     w = Convert.ToSingle(style[i][9]);
                     MR_bl = 1;
-                    double[] n = this.WidthAndHeight(1);
+                    double[] n = WidthAndHeight(1);
                     pb[i].BackColor = System.Drawing.Color.Transparent;
                     pb[i].BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle;
                     pb[i].Size = new System.Drawing.Size(Convert.ToInt32(Convert.ToSingle(n[0])), Convert.ToInt32(Convert.ToSingle(n[1])));
 
                     h = Convert.ToSingle(style[i][4]);
                     w = Convert.ToSingle(style[i][5]);
-                    double[] o = this.WidthAndHeight(1);
+                    double[] o = WidthAndHeight(1);
                     pb[i].Location = new System.Drawing.Point(Convert.ToInt32(o[0]), Convert.ToInt32(o[1]));
                     pb[i].Tag = (style[i][4] + "*" + style[i][5]);
                     pb[i].AccessibleName = "";
@@ -303,7 +303,7 @@ namespace SydeDex
                         h = Convert.ToSingle(style[i][8]);
                         w = Convert.ToSingle(style[i][9]);
                         MR_bl = 1;
-                        double[] kk = this.WidthAndHeight(1);
+                        double[] kk = WidthAndHeight(1);
                         lb[i].Size = new Size(Convert.ToInt32(Convert.ToSingle(kk[0])), Convert.ToInt32(Convert.ToSingle(kk[1])));
                         lb[i].AccessibleName = ("线条");
                     }
@@ -320,8 +320,8 @@ namespace SydeDex
                         // For barcode rows the sizes are read crosswise. XMSIZEW (9) gives the
                         // height and XMSIZEH (8) the width. They go through
                         // InterFaceHUnit/InterFaceWUnit, not WidthAndHeight.
-                        h = Convert.ToSingle(this.InterFaceHUnit(Convert.ToInt32(Convert.ToSingle(style[i][9]))));
-                        w = Convert.ToSingle(this.InterFaceWUnit(Convert.ToInt32(Convert.ToSingle(style[i][8]))));
+                        h = Convert.ToSingle(InterFaceHUnit(Convert.ToInt32(Convert.ToSingle(style[i][9]))));
+                        w = Convert.ToSingle(InterFaceWUnit(Convert.ToInt32(Convert.ToSingle(style[i][8]))));
                         lb[i].Size = new System.Drawing.Size(Convert.ToInt32(w), Convert.ToInt32(h));
 
                         // Setting these boxes fires txb_crossH/W_TextChanged, and cboCode at 281
@@ -395,7 +395,7 @@ namespace SydeDex
                                 h = Convert.ToSingle(style[i][8]);
                                 w = Convert.ToSingle(style[i][9]);
                                 MR_bl = 1;
-                                double[] kk = this.WidthAndHeight(1);
+                                double[] kk = WidthAndHeight(1);
                                 lb[i].BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle;
                                 lb[i].AutoSize = false;
                                 lb[i].Size = new System.Drawing.Size(Convert.ToInt32(Convert.ToSingle(kk[0])), Convert.ToInt32(Convert.ToSingle(kk[1])));
@@ -546,7 +546,7 @@ namespace SydeDex
                 // e.g. "12.6" becomes 13.
                 if (c.Text == ("llIIlllllIIllIIIIllllIIIIIIllllllllIIlllllIIllIIIIllllIIIIIIllllll") && txb_crossW.Text != "" && txb_crossW.Text != null)
                 {
-                    c.Width = Convert.ToInt32(this.InterFaceWUnit(Convert.ToInt32(Convert.ToSingle(this.txb_crossW.Text))));
+                    c.Width = Convert.ToInt32(InterFaceWUnit(Convert.ToInt32(Convert.ToSingle(this.txb_crossW.Text))));
                 }
             }
             #endregion
@@ -558,7 +558,7 @@ namespace SydeDex
             {
                 if (c.Text == ("llIIlllllIIllIIIIllllIIIIIIllllllllIIlllllIIllIIIIllllIIIIIIllllll") && txb_crossH.Text != "" && txb_crossH.Text != null)
                 {
-                    c.Height = Convert.ToInt32(this.InterFaceHUnit(Convert.ToInt32(Convert.ToSingle(this.txb_crossH.Text))));
+                    c.Height = Convert.ToInt32(InterFaceHUnit(Convert.ToInt32(Convert.ToSingle(this.txb_crossH.Text))));
                 }
             }
             #endregion
@@ -669,7 +669,7 @@ namespace SydeDex
                     cmb_mb.Text = txb_mbName.Text.Trim();
                     cmb_mb.Items.Add(txb_mbName.Text.Trim());
                     this.lab_secssed.Text = "模板名有效";
-                    this.panel.Controls.Clear();
+                    panel.Controls.Clear();
                     this.lab_secssed.Visible = true;
                 }
             }
@@ -684,12 +684,12 @@ namespace SydeDex
 
         private void 清空ToolStripMenuItem_Click(object sender, EventArgs e)
         {
-            if (this.panel.Controls.Count != 0)
+            if (panel.Controls.Count != 0)
             {
                 DialogResult dr = MessageBox.Show("您确定要清空所有项目？", "是否清空？", MessageBoxButtons.OKCancel, MessageBoxIcon.Question);
                 if (dr == DialogResult.OK)
                 {
-                    this.panel.Controls.Clear();
+                    panel.Controls.Clear();
                 }
             }
         }
@@ -743,7 +743,6 @@ namespace SydeDex
         }
 
         #region 方向键操作
-        public string linename;//判断方向键是否点击
         /// <summary>
         /// The selected control is found by its position string "Top*Left" in linename. Each move
         /// rewrites linename so the next key finds it again. Controls sharing that position all
@@ -760,7 +759,7 @@ namespace SydeDex
 
 
                 #region  假如点击 则坐标调整并坐标框显示 在焦点位置上 按住shift 坐标增减
-                foreach (Control c in this.panel.Controls)
+                foreach (Control c in panel.Controls)
                 {
 
                     name = c.Top.ToString() + "*" + c.Left.ToString();
@@ -791,10 +790,10 @@ namespace SydeDex
                                 xytag(c);
                                 break;
                             case Keys.Delete:
-                                this.panel.Controls.Remove(c);
+                                panel.Controls.Remove(c);
                                 break;
                             case Keys.Back:
-                                this.panel.Controls.Remove(c);
+                                panel.Controls.Remove(c);
                                 break;
                         }
 
@@ -824,9 +823,9 @@ namespace SydeDex
         /// </summary>
         private void xytag(Control C)
         {
-            this.h = C.Left;
-            this.w = C.Top;
-            double[] p0 = this.WidthAndHeight(2);
+            h = C.Left;
+            w = C.Top;
+            double[] p0 = WidthAndHeight(2);
             this.lab_X.Text = (Convert.ToInt32(p0[0])).ToString() + "mm";
             this.lab_Y.Text = Convert.ToInt32(p0[1]).ToString() + "mm";
             C.Tag = (Convert.ToInt32(p0[0])) + "*" + (Convert.ToInt32(p0[1]));
@@ -923,7 +922,7 @@ namespace SydeDex
         private void pl_sz_MouseMove(object sender, MouseEventArgs e)
         {
             // Keeps the marker between 0 and 8 pixels short of the panel's right edge.
-            if (e.Button == System.Windows.Forms.MouseButtons.Left && e.X >= 0 && e.X < this.panel.Width - 8)
+            if (e.Button == System.Windows.Forms.MouseButtons.Left && e.X >= 0 && e.X < panel.Width - 8)
             {
                 btn.Top = 0;
                 btn.Left = e.X;
@@ -931,7 +930,7 @@ namespace SydeDex
 
                 // The distance is measured from the nearer edge. For a 400-wide panel, e.X 100
                 // gives 108 and e.X 300 gives 92.
-                if (e.X <= this.panel.Width / 2 )//距左距
+                if (e.X <= panel.Width / 2 )//距左距
                 {
                     h = 0;
                     w = (e.X) + 8;
@@ -939,9 +938,9 @@ namespace SydeDex
                 else
                 {
                     h = 0;
-                    w =  (this.panel.Width - (e.X)) -8;
+                    w =  (panel.Width - (e.X)) -8;
                 }
-                double[] tx = this.WidthAndHeight(2);
+                double[] tx = WidthAndHeight(2);
                 string dd = Convert.ToString(Convert.ToInt32(tx[0])) + "mm";
                 toolTip1.SetToolTip(btn, dd);
 

@@ -7,6 +7,7 @@ using System.IO;
 using System.Drawing;
 using ThoughtWorks.QRCode.Codec;
 using BarcodeLib;
+using DentalLibrary;
 namespace SydeDex
 {
     public partial class FrmPrint : Form

@@ -11,6 +11,7 @@ using System.Drawing.Printing;
 
 using System.Runtime.InteropServices;
 using ThoughtWorks.QRCode.Codec;
+using DentalLibrary;
 
 
 

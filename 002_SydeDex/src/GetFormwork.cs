@@ -8,6 +8,7 @@ using System.Windows.Forms;
 using System.Data;
 using System.IO;
 using SydeDex;
+using DentalLibrary;
 namespace SydeDex
 {
     /// <summary>

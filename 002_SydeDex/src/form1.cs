@@ -11,6 +11,7 @@ using System.Data.SqlClient;
 using System.Data.OleDb;
 
 using BarcodeLib;
+using DentalLibrary;
 
 namespace SydeDex
 {

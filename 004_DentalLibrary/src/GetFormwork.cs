@@ -5,7 +5,6 @@ using DentalLibrary;
 using System.Drawing;
 using System.Data.SqlClient;
 using System.IO;
-using DentalSystem;
 
 ///自定义模板名称：C#
 ///功能说明：打印机打印

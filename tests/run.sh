@@ -10,6 +10,7 @@ export MONO_IOMAP=all
 xvfb-run -a mono "$runner" \
   tests/DentalLibrary.Tests/bin/Release/net48/DentalLibrary.Tests.dll \
   tests/lanteNia.Tests/bin/Release/net48/lanteNia.Tests.dll \
+  tests/BradeRixWebClient.Tests/bin/Release/net48/BradeRixWebClient.Tests.dll \
   -parallel none -noshadow -xml "$results/results.xml"
 status=$?
 python3 - "$results/results.xml" "$status" <<'PY'

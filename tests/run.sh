@@ -6,7 +6,7 @@ cd "$(dirname "$0")/.."
 bash ./build.sh || exit 1
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 results=$(mktemp -d)
-export MONO_IOMAP=all
+export MONO_IOMAP=all FONTCONFIG_FILE="$PWD/fonts/fonts.conf"
 xvfb-run -a mono "$runner" \
   tests/DentalLibrary.Tests/bin/Release/net48/DentalLibrary.Tests.dll \
   tests/lanteNia.Tests/bin/Release/net48/lanteNia.Tests.dll \

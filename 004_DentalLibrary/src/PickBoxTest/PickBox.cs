@@ -228,17 +228,17 @@ namespace PickBoxTest
                         // right edge. Example: startl 100, startw 60 and e.X 70 give left 158.
                         left = (startl + e.X < startl + startw - 2) ? startl + e.X : startl + startw - 2;
                         top = (startt + e.Y < startt + starth - 2) ? startt + e.Y : startt + starth - 2;
-                        width = startl + startw - m_control.Left;
-                        height = startt + starth - m_control.Top;
+                        width = startl + startw - left;
+                        height = startt + starth - top;
                         break;
                     case 1:
                         top = (startt + e.Y < startt + starth - 2) ? startt + e.Y : startt + starth - 2;
-                        height = startt + starth - m_control.Top;
+                        height = startt + starth - top;
                         break;
                     case 2:
                         width = (startw + e.X > 2) ? startw + e.X : 2;
                         top = (startt + e.Y < startt + starth - 2) ? startt + e.Y : startt + starth - 2;
-                        height = startt + starth - m_control.Top;
+                        height = startt + starth - top;
                         break;
                     case 3:
                         width = (startw + e.X > 2) ? startw + e.X : 2;
@@ -252,12 +252,12 @@ namespace PickBoxTest
                         break;
                     case 6:
                         left = (startl + e.X < startl + startw - 2) ? startl + e.X : startl + startw - 2;
-                        width = startl + startw - m_control.Left;
+                        width = startl + startw - left;
                         height = (starth + e.Y > 2) ? starth + e.Y : 2;
                         break;
                     case 7:
                         left = (startl + e.X < startl + startw - 2) ? startl + e.X : startl + startw - 2;
-                        width = startl + startw - m_control.Left;
+                        width = startl + startw - left;
                         break;
                 }
 

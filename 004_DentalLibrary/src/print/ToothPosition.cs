@@ -427,8 +427,8 @@ namespace DentalLibrary.print
 
             List<string> lisLPositions = new List<string>();
 
-            // Every element of teethPs except the last is copied into the merged list.
-            for (int i = 0; i <= teethPs.Length - 2; i++)
+            // Every element of teethPs is copied into the merged list.
+            for (int i = 0; i <= teethPs.Length - 1; i++)
                 lisLPositions.Add(teethPs[i]);
 
             for (int i = 0; i <= lostTeethPs.Length - 1;i++) 

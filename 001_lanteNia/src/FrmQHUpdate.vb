@@ -141,6 +141,8 @@ Public Class frmQHUpdate
             If frmQLogin.lblMsg.Text = "登录成功" Then
                 cmdMPSet.Enabled = True
                 cmdQHSet.Enabled = False
+                strUserName = frmQLogin.txtUserName.Text
+                strPassWord = frmQLogin.txtPassName.Text
             End If
         Catch ex As Exception
             txtMsg.Text = ex.Message
@@ -303,11 +305,11 @@ Public Class frmQHUpdate
     End Sub
 
     ''' <summary>
-    ''' Only clinics with orders not yet uploaded and with uploadable products are offered.
+    ''' Only clinics with orders in the chosen upload state and with uploadable products are offered.
     ''' </summary>
     Private Sub GetHospitalName()
         Dim dt As DataTable
-        dt = GetDataResult("select distinct Hname from mechanic where   inputdate >='" + dtpStart.Value.ToShortDateString + "' and inputdate <='" + dtpEnd.Value.ToShortDateString + "' and id in (select mid from mdetail where toothkind in (select name from Product where id in (select distinct Productid from braderixProSet))) and id not in (select mid from lanteNiaID)")
+        dt = GetDataResult("select distinct Hname from mechanic where   inputdate >='" + dtpStart.Value.ToShortDateString + "' and inputdate <='" + dtpEnd.Value.ToShortDateString + " 23:59:59' and id in (select mid from mdetail where toothkind in (select name from Product where id in (select distinct Productid from braderixProSet))) and id " + IIf(radUnLoad.Checked, "not ", "") + "in (select mid from lanteNiaID)")
         ' Clearing the source first makes the list rebind even when the new table has the same
         ' columns.
         cblHospital.DataSource = Nothing
@@ -324,7 +326,7 @@ Public Class frmQHUpdate
         Dim eDate As String = dtpEnd.Value.ToShortDateString + " 23:59:59"
 
         Dim dt As DataTable
-        dt = GetDataResult("select distinct top 120 hospital from orders  where Order_ID in (select Order_ID from ordersdetail,products where ordersdetail.productid=products.id and  itemname in (select name from braderixProduct  where id in (select distinct Productid from braderixProSet)))  and Order_ID not in (select mid from lanteNiaID)  and indate>='" + sDate + "' and indate<='" + eDate + "'")
+        dt = GetDataResult("select distinct top 120 hospital from orders  where Order_ID in (select Order_ID from ordersdetail,products where ordersdetail.productid=products.id and  itemname in (select name from braderixProduct  where id in (select distinct Productid from braderixProSet)))  and Order_ID " + IIf(radUnLoad.Checked, "not ", "") + "in (select mid from lanteNiaID)  and indate>='" + sDate + "' and indate<='" + eDate + "'")
         cblHospital.DataSource = Nothing
         Application.DoEvents()
         cblHospital.DataSource = dt
@@ -473,6 +475,8 @@ Public Class frmQHUpdate
             ps.MRemark = ""
             If strSoftKind = "2" Then
                 ps.TPosition = getToothPos(dgvContent.Rows(intPrintRow).Cells(13).Value.ToString).Split(",")
+            ElseIf strSoftKind = "1" Then
+                ps.TPosition = dgvContent.Rows(intPrintRow).Cells(13).Value.ToString.Split("|").SelectMany(Function(q, i) q.Trim.Select(Function(c) (i + 1) & c)).ToArray
             Else
                 ps.TPosition = dgvContent.Rows(intPrintRow).Cells(13).Value.ToString.Split(",")
             End If

@@ -168,6 +168,7 @@ Module modFunction
         Dim Pos As String = ""
         Dim i As Integer = 0
 
+        strUp = "" : strDown = ""
         strPos = Trim(strPos)
         Dim str1 As String = ""
         Dim str2 As String = ""
@@ -192,8 +193,6 @@ Module modFunction
                 str4 = str4 & strPos.Substring(i + 1, 1)
                 i = i + 1
             ElseIf (strPos.Substring(i, 1) = "5") Then '上颌
-                ' strUp and strDown are only assigned when 5 or 6 appears; otherwise they keep
-                ' whatever the caller passed in.
                 strUp = "上颌"
                 i = i + 1
 

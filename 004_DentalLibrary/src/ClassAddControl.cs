@@ -551,7 +551,7 @@ namespace DentalLibrary
                         {
                             ff = ff | FontStyle.Bold | FontStyle.Underline;
                         }
-                        else if (drawstr[i][5] == "True" && drawstr[i][8] == "Flase")
+                        else if (drawstr[i][5] == "True" && drawstr[i][8] == "False")
                         {
                             ff |= FontStyle.Underline;
                         }

@@ -522,16 +522,16 @@ namespace DentalLibrary
                                 POrder.AcceptDate = TimeLX(POrder.AcceptDate, Gmb);
                                 break;
                             case 5:
-                                POrder.FinishDateTime = TimeLX(POrder.FinishDateTime, Gmb);
+                                POrder.Sendtime = TimeLX(POrder.Sendtime, Gmb);
                                 break;
                             case 11:
-                                POrder.Sendtime = TimeLX(POrder.Sendtime, Gmb);
+                                POrder.PrintdateTime = TimeLX(POrder.PrintdateTime, Gmb);
                                 break;
                             case 15:
                                 POrder.PlanDateTime = TimeLX(POrder.PlanDateTime, Gmb);
                                 break;
                             case 16:
-                                POrder.PrintdateTime = TimeLX(POrder.PrintdateTime, Gmb);
+                                POrder.FinishDateTime = TimeLX(POrder.FinishDateTime, Gmb);
                                 break;
 
 
@@ -642,16 +642,16 @@ namespace DentalLibrary
                             POrder.AcceptDate = TimeLX(POrder.AcceptDate, Gmb);
                             break;
                         case 5:
-                            POrder.FinishDateTime = TimeLX(POrder.FinishDateTime, Gmb);
+                            POrder.Sendtime = TimeLX(POrder.Sendtime, Gmb);
                             break;
                         case 11:
-                            POrder.Sendtime = TimeLX(POrder.Sendtime, Gmb);
+                            POrder.PrintdateTime = TimeLX(POrder.PrintdateTime, Gmb);
                             break;
                         case 15:
                             POrder.PlanDateTime = TimeLX(POrder.PlanDateTime, Gmb);
                             break;
                         case 16:
-                            POrder.PrintdateTime = TimeLX(POrder.PrintdateTime, Gmb);
+                            POrder.FinishDateTime = TimeLX(POrder.FinishDateTime, Gmb);
                             break;
 
 
@@ -667,7 +667,7 @@ namespace DentalLibrary
 
 
                     // Same field order as information.
-                    string[] values1 = { POrder.OrderId, POrder.Hospital, POrder.Doctor, POrder.Patient, POrder.AcceptDate,POrder.Sendtime, POrder.Remark, POrder.District, POrder.Sendman, POrder.BoxNo, POrder.CustomNum, POrder.PrintdateTime, POrder.Operators, POrder.AllCount, POrder.DXprice, POrder.PlanDateTime, POrder.FinishDateTime, POrder.Annex, POrder.PatientAge, POrder.DRemark, POrder.OrderType, POrder.TryType, POrder.HAddress, POrder.Htel, POrder.HRemark, POrder.Instruction, POrder.HospotalNum, POrder.ModleNum };
+                    string[] values1 = { POrder.OrderId, POrder.Hospital, POrder.Doctor, POrder.Patient, POrder.AcceptDate,POrder.Sendtime, POrder.Remark, POrder.District, POrder.Sendman, POrder.BoxNo, POrder.CustomNum, POrder.PrintdateTime, POrder.Operators, POrder.AllCount, POrder.DXprice, POrder.PlanDateTime, POrder.FinishDateTime, POrder.Annex, POrder.PatientAge, POrder.DRemark, POrder.OrderType, POrder.TryType, POrder.HAddress, POrder.Htel, POrder.HRemark, POrder.Instruction, POrder.HospotalNum, POrder.ModleNum, POrder.PayKind, POrder.CompanyNo, POrder.OrderNo };
                     string OrderAdd = Convert.ToString(values1[index]);
                     Gmb.gpi.DrawString(OrderAdd, font_, Brushes.Black, TYX, TYY);
                 }

@@ -7,7 +7,7 @@ cd "$(dirname "$0")/.."
 bash ./build.sh || exit 1
 runner=$(dirname "$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)")
 results=$(mktemp -d)
-export MONO_IOMAP=all FONTCONFIG_FILE="$PWD/fonts/fonts.conf"
+export MONO_IOMAP=all FONTCONFIG_FILE="$PWD/fonts/fonts.conf" PATH="$PWD/stubs/osql/bin/Release/net48:$PATH"
 dotnet stubs/SqlServer/bin/Release/net10.0/SqlServer.dll --port 14330 --data "$results/sqldata" \
   --login sa:123 > "$results/sqlserver.log" 2>&1 &
 sql_pid=$!

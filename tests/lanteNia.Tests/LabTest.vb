@@ -1,13 +1,20 @@
 ' Test helpers: a fresh database on the SQL Server stand-in that tests/run.sh starts (port 14330),
 ' made by Drarolio.sql and named in regedit.xml beside the test runner, where lanteNia reads it;
-' a closer for the modal boxes the forms show, which records their text; and calls of the forms'
-' event handlers.
+' the order-service stand-in hosted in this process at the address App.config names; a closer for
+' the modal boxes the forms show, which records their text; and calls of the forms' event handlers.
 Imports System.IO
 Imports System.Reflection
 Imports System.Text.RegularExpressions
+Imports Xunit
 
 Public Module LabTest
     Public Const Server As String = "127.0.0.1,14330"
+    Private ReadOnly service As New Lazy(Of ServiceModel.ServiceHost)(
+        Function() BradeRix.StandIn.BradeRixService.Start("http://127.0.0.1:18082/BradeRixService.asmx", Nothing))
+
+    Public Sub StartService()
+        Assert.NotNull(service.Value)
+    End Sub
 
     Public Function CreateDatabase(name As String, Optional softKind As String = "0") As String
         Dim db As String = name & "_" & DateTime.Now.Ticks
@@ -34,6 +41,8 @@ Public Module LabTest
     Public Class DialogCloser
         Implements IDisposable
         Public ReadOnly Messages As New List(Of String)
+        ''' <summary>Runs on a modal form that is not a message box before it is closed.</summary>
+        Public Answer As Action(Of Form)
         Private WithEvents ticker As New Timer With {.Interval = 50, .Enabled = True}
 
         Private Sub Tick(sender As Object, e As EventArgs) Handles ticker.Tick
@@ -41,6 +50,7 @@ Public Module LabTest
                 If f.Modal Then
                     Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                     Messages.Add(If(text Is Nothing, f.Name, CStr(text.GetValue(f))))
+                    If text Is Nothing AndAlso Answer IsNot Nothing Then Answer(f)
                     f.Close()
                 End If
             Next

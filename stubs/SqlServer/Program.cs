@@ -39,6 +39,7 @@ namespace SqlStandIn
             Directory.CreateDirectory(data);
             Database.Folder = Path.GetFullPath(data);
             SQLitePCL.Batteries_V2.Init();
+            System.Text.Encoding.RegisterProvider(System.Text.CodePagesEncodingProvider.Instance);
             var l = new TcpListener(IPAddress.Parse(host), port);
             l.Start();
             Console.WriteLine("SQL Server stand-in listening on " + host + ":" + port + ", data in " + Database.Folder);

@@ -78,7 +78,17 @@ namespace SqlStandIn
             net.Flush();
         }
 
-        public static readonly byte[] Collation = { 0x09, 0x04, 0xD0, 0x00, 0x34 }; // Latin1_General_CI_AS
+        // Chinese_PRC_CI_AS: clients encode varchar parameters in its code page, 936 (GBK).
+        public static readonly byte[] Collation = { 0x04, 0x08, 0xD0, 0x00, 0x00 };
+
+        // The code page of a collation (LCID and sort id): varchar values are sent in it.
+        public static Encoding Ansi(byte[] c)
+        {
+            int lcid = c[0] | c[1] << 8 | (c[2] & 0x0F) << 16, lang = lcid & 0x3FF;
+            int cp = c[4] != 0 ? 1252 : lang == 0x04 ? (lcid == 0x0404 || lcid == 0x0C04 || lcid == 0x1404 ? 950 : 936)
+                : lang == 0x11 ? 932 : lang == 0x12 ? 949 : 1252;
+            return Encoding.GetEncoding(cp);
+        }
 
         public void EnvChange(byte kind, string nv, string ov)
         {
@@ -344,14 +354,14 @@ namespace SqlStandIn
                 case 0x24: { U8(); int n = U8(); t = new TType(TK.String, 36); if (n == 0) return null; return new Guid(Take(16)).ToString().ToUpperInvariant(); }
                 case 0xE7: case 0xEF: case 0xA7: case 0xAF:
                     {
-                        int max = U16(); Take(5);
+                        int max = U16(); var coll = Take(5);
                         bool uni = ty == 0xE7 || ty == 0xEF;
                         t = new TType(TK.String, max == 0xFFFF ? -1 : (uni ? max / 2 : max));
                         byte[] b;
                         if (max == 0xFFFF) b = ReadPlp();
                         else { int n = U16(); if (n == 0xFFFF) return null; b = Take(n); }
                         if (b == null) return null;
-                        return uni ? Encoding.Unicode.GetString(b) : Encoding.Default.GetString(b);
+                        return uni ? Encoding.Unicode.GetString(b) : TdsWriter.Ansi(coll).GetString(b);
                     }
                 case 0xA5: case 0xAD:
                     {
@@ -361,12 +371,12 @@ namespace SqlStandIn
                     }
                 case 0x63: case 0x23: case 0x22:
                     {
-                        I32(); if (ty != 0x22) Take(5);
+                        I32(); var coll = ty != 0x22 ? Take(5) : null;
                         t = ty == 0x22 ? new TType(TK.Binary) : new TType(TK.String, -1);
                         int n = I32(); if (n == -1) return null;
                         var b = Take(n);
                         if (ty == 0x22) return b;
-                        return ty == 0x63 ? Encoding.Unicode.GetString(b) : Encoding.Default.GetString(b);
+                        return ty == 0x63 ? Encoding.Unicode.GetString(b) : TdsWriter.Ansi(coll).GetString(b);
                     }
                 case 0xF1: { U8(); t = new TType(TK.String, -1); var b = ReadPlp(); return b == null ? null : Encoding.Unicode.GetString(b); }
                 default:

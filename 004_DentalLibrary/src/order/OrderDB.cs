@@ -102,7 +102,7 @@ namespace DentalLibrary.order
                     "ISNULL(e.finished, 0) AS orderfinished, " +
                     "ISNULL(e.needsend, 0) AS orderSendState, " +
                     "ISNULL(e.sub, 0.0) AS ordersub, " +
-                    "ISNULL(price, 0.0) AS orderpriced, " +
+                    "ISNULL(priced, 0.0) AS orderpriced, " +
                     "ISNULL(e.sendman, '') AS ordersalesman, " +
                     "ISNULL(e.deliverdate, '') AS orderdeliverdate, " +
                     "ISNULL(e.boxno, '') AS orderboxno, " +
@@ -777,7 +777,7 @@ namespace DentalLibrary.order
                     "ISNULL(e.acceptdate, '') AS orderacceptdate, " +
                     "ISNULL(e.finished, 0) AS orderfinished, " +
                     "ISNULL(e.sub, 0.0) AS ordersub, " +
-                    "ISNULL(price, 0.0) AS orderpriced, " +
+                    "ISNULL(priced, 0.0) AS orderpriced, " +
                     "ISNULL(e.sendman, '') AS ordersalesman, " +
                     "ISNULL(e.deliverdate, '') AS orderdeliverdate, " +
                     "ISNULL(e.boxno, '') AS orderboxno, " +

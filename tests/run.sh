@@ -14,7 +14,7 @@ sql_pid=$!
 trap 'kill $sql_pid 2>/dev/null' EXIT
 for i in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 0.2; done
 status=0
-for t in DentalLibrary.Tests lanteNia.Tests BradeRixWebClient.Tests; do
+for t in DentalLibrary.Tests lanteNia.Tests BradeRixWebClient.Tests SydeDex.Tests; do
   bin=tests/$t/bin/Release/net48
   # The runner runs from the test's own folder, so Application.StartupPath is that folder.
   cp "$runner"/xunit.* "$bin"/

@@ -115,7 +115,7 @@ create table InterOuterReason (ID int identity(1,1) primary key, Reason nvarchar
 GO
 if object_id('InternalRedoDetail') is null
 create table InternalRedoDetail (id int identity(1,1) primary key, internalredoid int, EmployeeName nvarchar(50),
-  ProcessName nvarchar(50), TeethName nvarchar(100))
+  ProcessName nvarchar(50), TeethName nvarchar(100), TeethNum int)
 GO
 if object_id('InternalRedoProduct') is null
 create table InternalRedoProduct (id int identity(1,1) primary key, internalredoid int, teethname nvarchar(100),
@@ -148,8 +148,8 @@ as
 begin
   declare @pos nvarchar(1000)
   set @pos = ''
-  select @pos = @pos + case when @pos = '' then '' else ',' end + TPosition
-    from mdetail where MID = @mid and ToothKind = @toothkind order by TPosition
+  select @pos = @pos + ',' + TPosition from mdetail where MID = @mid and ToothKind = @toothkind order by TPosition
+  if len(@pos) > 0 set @pos = substring(@pos, 2, len(@pos))
   return @pos
 end
 GO
@@ -198,8 +198,8 @@ from tb_xmys ys join tb_xm xm on ys.xmid = xm.xmid join tb_mb mb on ys.mbid = mb
   join tb_paper p on mb.zzid = p.zzid
 GO
 insert into tb_paper (zzname, zsizew, zsizeh) values ('订单卡>100*150', 150, 100)
-insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (0, 'line', 'line', 0, 0)
-insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (1, 'pic', 'pic', 0, 0)
+insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (0, 'line', '', 0, 0)
+insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (1, 'pic', '', 0, 0)
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (-1, '自定义', 'custom.othername', 0, 0)
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (-2, '条形码keywords', 'barcode', 0, 0)
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (66, '二维码keywords', 'qrcode', 0, 0)
@@ -224,7 +224,7 @@ insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (18, '制作完成�
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (19, '随单附件', 'MAnnex.Annex', 1, 18)
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (20, '患者年龄', 'Mechanic.PAge', 1, 19)
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (21, '医生备注', 'Doctor.Remark', 1, 20)
-insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (22, '订单类型', 'Mechanic.ReDoKind', 1, 21)
+insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (22, '订单类型', 'Mechanic.prokind', 1, 21)
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (23, '试戴类型', 'Mechanic.mquality', 1, 22)
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (24, '医院地址', 'Hospital.Address', 1, 23)
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (25, '医院电话', 'Hospital.Tel', 1, 24)
@@ -255,7 +255,7 @@ insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (49, '内返接收�
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (50, '内返时间', 'InternalRedo.ReDoTime', 3, 7)
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (51, '内返产品', 'InternalRedoProduct.teethname', 3, 8)
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (52, '内返牙位', 'InternalRedoProduct.TeethPosition', 3, 9)
-insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (53, '内返数量', 'InternalRedoDetail.TeethName', 3, 10)
+insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (53, '内返数量', 'InternalRedoDetail.TeethNum', 3, 10)
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (70, '去向工序', 'ReDoDetail.NextDept', 4, 1)
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (71, '外返类别', 'Mechanic.ReDoKind', 4, 2)
 insert into tb_xm (xmid, xmname, xmdata, lxid, xmnum) values (72, '外返责任人', 'ReasonPerson.Ename', 4, 3)

@@ -432,26 +432,24 @@ namespace SydeDex
                                 CLS[ii] = c;
 
                             }
-                            else if (c.Text == "Code")//二维码
+                            else if (c.Text == "llIIlllllIIllIIIIllllIIIIIIllllllllIIlllllIIllIIIIllllIIIIIIllllll")//二维码
                             {
                                 string[] size = c.Name.Split(Convert.ToChar('*'));
                                 h = Convert.ToSingle(size[0]);
                                 w = Convert.ToSingle(size[1]);
-                                // Code elements scale straight from the pixel size stored in Name
-                                // as height*width, without WidthAndHeight. For example, "100*80"
-                                // at 50% gives a 40x50 control.
-                                c.Size = new Size(Convert.ToInt32(w * MR_bl), Convert.ToInt32(h * MR_bl));
+                                // Name holds the barcode's height*width in millimetres, scaled as
+                                // txb_crossH/txb_crossW do.
+                                c.Size = new Size(Convert.ToInt32(InterFaceWUnit(Convert.ToInt32(w))), Convert.ToInt32(InterFaceHUnit(Convert.ToInt32(h))));
                             }
                             else//矩形
                             {
-                                // Rectangle size comes from AccessibleDescription as written by
-                                // pbE_SizeChange. The result indices are swapped back when
-                                // building Size.
+                                // Size comes from AccessibleDescription: "W*H" for rectangles
+                                // (pbE_SizeChange), "H*W" for text labels (lab_Y_SizeChanged).
                                 string[] size = c.AccessibleDescription.Split(Convert.ToChar('*'));
                                 h = Convert.ToSingle(size[0]);
                                 w = Convert.ToSingle(size[1]);
                                 double[] hAndw = WidthAndHeight(1);
-                                c.Size = new Size(Convert.ToInt32(hAndw[1]), Convert.ToInt32(hAndw[0]));
+                                c.Size = c is PictureBox ? new Size(Convert.ToInt32(hAndw[1]), Convert.ToInt32(hAndw[0])) : new Size(Convert.ToInt32(hAndw[0]), Convert.ToInt32(hAndw[1]));
                                 CLS[ii] = c;
                             }
 
@@ -503,7 +501,7 @@ namespace SydeDex
                 // from here.
                 peL.Name = txb_width.Text + "*" + txb_lineL.Text;
             }
-            if (peL.Text == "Code")
+            if (peL.Text == "llIIlllllIIllIIIIllllIIIIIIllllllllIIlllllIIllIIIIllllIIIIIIllllll")
             {
                 h = peL.Height;
                 w = peL.Width;
@@ -521,6 +519,8 @@ namespace SydeDex
         /// </summary>
         private void lab_Y_SizeChanged(object sender, EventArgs e)
         {
+            // Mono resizes an autosize label when it is parented, before Load has set the DPI.
+            if (DPI_x == 0) return;
             Label peL = (Label)sender;
             h = peL.Height;
             w = peL.Width;
@@ -705,9 +705,9 @@ namespace SydeDex
                     //修改tb_xmys表，先删除mbid的条件
                     foreach (Control c in panel.Controls)
                     {
-                        // Labels whose text is "line" or "Code" are matched here before the
-                        // general Label branch, so they are saved with xmid 0 or -2 rather than as
-                        // text fields. Rectangles use xmid 1.
+                        // Lines ("line") and barcodes (their marker text) are matched here before
+                        // the general Label branch, so they are saved with xmid 0 or -2 rather than
+                        // as text fields. Rectangles use xmid 1.
                         if (c.Text == "line")//直线
                         {
                             string[] size = c.Name.Split(Convert.ToChar('*'));
@@ -720,7 +720,7 @@ namespace SydeDex
                             sqlcom.CommandText = inst;
                             sqlcom.ExecuteNonQuery();
                         }
-                        else if (c.Text == "Code")//二维码
+                        else if (c.Text == "llIIlllllIIllIIIIllllIIIIIIllllllllIIlllllIIllIIIIllllIIIIIIllllll")//二维码
                         {
                             string[] size = c.Name.Split(Convert.ToChar('*'));
                             string[] size1 = c.Tag.ToString().Split(Convert.ToChar('*'));

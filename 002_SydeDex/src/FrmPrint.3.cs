@@ -247,11 +247,14 @@ namespace SydeDex
                 double[] xy = WidthAndHeight(1);
                 lb[i].Location = new System.Drawing.Point(Convert.ToInt32(xy[0]), Convert.ToInt32(xy[1]));
                 lb[i].AccessibleName = style[i][10];
+                // The stored size ("H*W" mm), kept unless SizeChanged rewrites it: an autosize
+                // label already at its size gets no SizeChanged, and the save reads this.
+                lb[i].AccessibleDescription = style[i][8] + "*" + style[i][9];
                 // Format is newline flag, then date flag, then time format. With isnewline 0 and
                 // an empty timeLX, a date or time item becomes "01YYYY-MM-DD" and any other item
                 // "00".
                 lb[i].AccessibleDefaultActionDescription = style[i][11] + "0" + style[i][12];
-                if (lb[i].AccessibleName.IndexOf("日期") > -1 || lb[i].AccessibleName.IndexOf("时间") > -1)
+                if (style[i][7].IndexOf("日期") > -1 || style[i][7].IndexOf("时间") > -1)
                 {
                     if (style[i][12] == "")
                     {

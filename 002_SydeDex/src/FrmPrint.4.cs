@@ -430,7 +430,8 @@ namespace SydeDex
         private int insertmb(string mb, int zzid)
         {
             // The line needs the seven fields DCmb writes:
-            // mbname|printcross|rowpicth|timelx|pricelx|mblx|howmanytoothkind.
+            // mbname|printcross|rowpicth|timelx|pricelx|mblx|howmanytoothkind. printcross is
+            // "1"/"0", or "True"/"False" where the column is a bit, as the loader accepts.
             string[] belt = mb.Split('|');
 
             int mbid = 0;
@@ -440,7 +441,7 @@ namespace SydeDex
             if (mbid == -1)//-1则说明数据库中并无此模板
             {//准备创建模板
                 sqlstr = "insert into tb_mb (mbname,zzid,printcross,rowpicth,timelx,pricelx,mblx,howmanytoothkind) values ";
-                sqlstr = sqlstr + "('" + SqlText(belt[0]) + "','" + zzid + "','" + Convert.ToInt32(belt[1]) + "','" + Convert.ToSingle(belt[2]) + "','" + SqlText(belt[3]) + "','" + SqlText(belt[4]) + "'";
+                sqlstr = sqlstr + "('" + SqlText(belt[0]) + "','" + zzid + "','" + (belt[1] == "True" || belt[1] == "1" ? 1 : 0) + "','" + Convert.ToSingle(belt[2]) + "','" + SqlText(belt[3]) + "','" + SqlText(belt[4]) + "'";
                 sqlstr = sqlstr + ",'" + SqlText(belt[5]) + "','" + SqlText(belt[6]) + "')";
                 CLsql.getsqlcom(sqlstr);
                 // The new id is read back by name.
@@ -535,6 +536,7 @@ namespace SydeDex
                  {
                      Label l = li((Label)C);
                      l.Location = new Point(0,10);
+                     xytag(l);
                      panel.Controls.Add(l);//新控件的复制
                      break;
                  }
@@ -557,6 +559,7 @@ namespace SydeDex
             l.Name = HL.Name;
             l.BorderStyle = HL.BorderStyle;
             l.BackColor = HL.BackColor;
+            l.Font = HL.Font;
 
             l.MouseClick += new MouseEventHandler(lab_Y_MouseClick);
             l.MouseDown += new MouseEventHandler(peL_MouseDown);
@@ -625,7 +628,11 @@ namespace SydeDex
 
         private void labHelp_Click(object sender, EventArgs e)
         {
-            System.Diagnostics.Process.Start("单据打印设置说明书.doc");
+            // Mono's shell start cannot open a document; on Linux xdg-open does.
+            if (Environment.OSVersion.Platform == PlatformID.Unix)
+                System.Diagnostics.Process.Start("xdg-open", "单据打印设置说明书.doc");
+            else
+                System.Diagnostics.Process.Start("单据打印设置说明书.doc");
         }
 
         private void ckbCard_Click(object sender, EventArgs e)
@@ -761,8 +768,9 @@ namespace SydeDex
         }
         private void cmb_timeLX_SelectedIndexChanged(object sender, EventArgs e)
         {
-            // Acts only when an item is named and label_name_selected is nonzero.
-            if (cmb_timeLX.SelectedItem != null && txb_XMname.Text != "" && label_name_selected != 0)
+            // Acts only while the box is enabled (a date or time item is selected), an item is
+            // named and label_name_selected is nonzero.
+            if (cmb_timeLX.Enabled && cmb_timeLX.SelectedItem != null && txb_XMname.Text != "" && label_name_selected != 0)
             {
                 foreach (Control ctrl in FrmPrint.panel.Controls)//根据项目选择时间类型
                 {

@@ -32,7 +32,8 @@ namespace SydeDex
             InitializeComponent();
         }
         /// <summary>
-        /// Custom items are told apart by a numeric Name at or above this value.
+        /// The next custom item's Name. Custom items are numbered from 100000 up, so this grows
+        /// past every custom item already made.
         /// </summary>
         private int ZDYlab = 100000;//给自定义的控件定义初始值
         private static Int32 DPI_x;
@@ -661,7 +662,7 @@ namespace SydeDex
                 if (senderLab.Name != "" && senderLab.Name != null)
                 {
                     // The label's Name holds the item's xmid from the menu Tag, or a value from
-                    // ZDYlab upward for custom items. It must be numeric or Convert.ToInt32
+                    // 100000 upward for custom items. It must be numeric or Convert.ToInt32
                     // throws.
                     label_name_selected = Convert.ToInt32(senderLab.Name);
                 }
@@ -933,10 +934,9 @@ namespace SydeDex
             {
                 foreach (Control control in panel.Controls)
                 {
-                    // Controls whose Name is a number from ZDYlab (100000) upward are custom
-                    // items, and their visible text is replaced. The other branch changes only
-                    // AccessibleName.
-                    if (label_name_selected >= ZDYlab && control.Name == label_name_selected + "")
+                    // The selected item is the control named label_name_selected. Custom items
+                    // (Name 100000 upward) get the text itself; other items only AccessibleName.
+                    if (label_name_selected >= 100000 && control.Name == label_name_selected + "")
                     {
                         control.Text = txb_othername.Text.Trim();
                         break;

@@ -1816,7 +1816,7 @@ namespace DentalLibrary
                     {
                         toothdown = toothdown.Replace(fourthlost[i], lostvalue);
                     }
-                    g.DrawString(toothdown, toothFont, Brushes.Black, x - toothdown.Length * fontsizeH * 0.5f - 1.5f, y + 0.5f);
+                    g.DrawString(toothdown, toothFont, Brushes.Black, x - toothdown.Length * fontsizeH * 0.48f - 1.5f, y + 0.5f);
                 }
             }
         }
@@ -2045,8 +2045,8 @@ namespace DentalLibrary
             {
                 if (PrintDefinPrice == 1)
                 {
-                    mechanic = " select Case (select top 1 Isnull(hp.id,0) from HospitalPriceRange hp  ";
-                    mechanic = mechanic + " join Hospital h on hp.hid=h.id Where h.name=HName and PName=Toothkind)  ";
+                    mechanic = " select Case Isnull((select top 1 hp.id from HospitalPriceRange hp  ";
+                    mechanic = mechanic + " join Hospital h on hp.hid=h.id Where h.name=HName and PName=Toothkind),0)  ";
                     // An average, not a sum. Example: three lines at 100, 100 and 130 give 110.00.
                     mechanic = mechanic + " when  0 then Cast( Sum(md.Price)/Count(md.MID) as decimal(10,2) ) ";
                     mechanic = mechanic + " else Isnull((Select top 1 Price from pvalue Where HID =(select id from hospital where name=HName) and PName =Toothkind),0) end pri ";
@@ -2074,8 +2074,8 @@ namespace DentalLibrary
             {
                 if (PrintDefinPrice == 1)
                 {
-                    mechanic = " select Case (select top 1 Isnull(hp.id,0) from HospitalRPriceRange hp  ";
-                    mechanic = mechanic + " join Hospital h on hp.hid=h.id Where h.name=HName and PName=Toothkind)  ";
+                    mechanic = " select Case Isnull((select top 1 hp.id from HospitalRPriceRange hp  ";
+                    mechanic = mechanic + " join Hospital h on hp.hid=h.id Where h.name=HName and PName=Toothkind),0)  ";
                     mechanic = mechanic + " when  0 then Cast( Sum(md.RPrice)/Count(md.MID) as decimal(10,2) ) ";
                     mechanic = mechanic + " else Isnull((Select top 1 RPrice from pvalue Where HID =(select id from hospital where name=HName) and PName =Toothkind),0) end pri ";
                     mechanic = mechanic + " from mdetail md join mechanic m on md.mid=m.id Where MID =" + mid + " and toothkind='" + SqlText(toothkind) + "' ";
@@ -2126,8 +2126,8 @@ namespace DentalLibrary
                 // when Kind is 1.
                 if (PrintDefinPrice == 1 && Kind == 1)
                 {
-                    mechanic = " select Case (select top 1 Isnull(hp.id,0) from HospitalPriceRange hp  ";
-                    mechanic = mechanic + " join Hospital h on hp.hid=h.id Where h.name=HName and PName=Toothkind)  ";
+                    mechanic = " select Case Isnull((select top 1 hp.id from HospitalPriceRange hp  ";
+                    mechanic = mechanic + " join Hospital h on hp.hid=h.id Where h.name=HName and PName=Toothkind),0)  ";
                     mechanic = mechanic + " when  0 then Cast( Sum(md.Price)/Count(md.MID) as decimal(10,2) ) ";
                     mechanic = mechanic + " else Isnull((Select top 1 Price from pvalue Where HID =(select id from hospital where name=HName) and PName =Toothkind),0) end pri ";
                     mechanic = mechanic + " from mdetail md join mechanic m on md.mid=m.id Where MID =" + mid + " and toothkind='" + SqlText(toothkind) + "' ";
@@ -2154,8 +2154,8 @@ namespace DentalLibrary
             {
                 if (PrintDefinPrice == 1 && Kind == 1)
                 {
-                    mechanic = " select Case (select top 1 Isnull(hp.id,0) from HospitalRPriceRange hp  ";
-                    mechanic = mechanic + " join Hospital h on hp.hid=h.id Where h.name=HName and PName=Toothkind)  ";
+                    mechanic = " select Case Isnull((select top 1 hp.id from HospitalRPriceRange hp  ";
+                    mechanic = mechanic + " join Hospital h on hp.hid=h.id Where h.name=HName and PName=Toothkind),0)  ";
                     mechanic = mechanic + " when  0 then Cast( Sum(md.RPrice)/Count(md.MID) as decimal(10,2) ) ";
                     mechanic = mechanic + " else Isnull((Select top 1 RPrice from pvalue Where HID =(select id from hospital where name=HName) and PName =Toothkind),0) end pri ";
                     mechanic = mechanic + " from mdetail md join mechanic m on md.mid=m.id Where MID =" + mid + " and toothkind='" + SqlText(toothkind) + "' ";

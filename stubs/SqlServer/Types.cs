@@ -87,6 +87,9 @@ namespace SqlStandIn
         {
             if (a == null || a.K == TK.Unknown) return b ?? Unknown;
             if (b == null || b.K == TK.Unknown) return a;
+            // With a decimal, money counts as decimal(19,4).
+            if (a.K == TK.Money && b.K == TK.Decimal) a = new TType(TK.Decimal, 19, 4);
+            if (b.K == TK.Money && a.K == TK.Decimal) b = new TType(TK.Decimal, 19, 4);
             if (a.K == TK.Decimal && b.K == TK.Decimal) return new TType(TK.Decimal, Math.Max(a.P, b.P), Math.Max(a.S, b.S));
             if (a.K == TK.String && b.K == TK.String) return new TType(TK.String, a.Len < 0 || b.Len < 0 ? -1 : Math.Max(a.Len, b.Len));
             return Rank(a.K) >= Rank(b.K) ? a : b;

@@ -17,6 +17,9 @@ Public Module LabTest
     End Sub
 
     Public Function CreateDatabase(name As String, Optional softKind As String = "0") As String
+        ' As lanteNia's start does (My.MyApplication), forms install no synchronization context.
+        WindowsFormsSynchronizationContext.AutoInstall = False
+        Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
         Dim db As String = name & "_" & DateTime.Now.Ticks
         WriteRegedit(softKind, db)
         Dim script As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Drarolio.sql"))

@@ -1,0 +1,43 @@
+using System.Collections.Generic;
+using System.Drawing;
+using DentalLibrary;
+using Xunit;
+using ZXing;
+
+// GetFormwork.OrderDirect with a PrintInternalModel: the internal-redo slip, drawn from the
+// models (not the order tables) on the template's items.
+public class InternalRedoTests
+{
+    [Fact]
+    public void SlipPrintsOrderPayCompanyBatchAndRedoFields()
+    {
+        string db = TestDatabase.Create("internal_slip");
+        // Items at (top, left) mm on a 400 x 300 mm card; the barcode is 200 x 40 px (width in
+        // xmsizeh, height in xmsizew, as the designer stores it); 内返原因 wraps in 140 x 20 mm.
+        var items = new (int, float, float, string)[] {
+            (30, 60, 5, "月结"), (31, 60, 150, "GS01"), (32, 80, 5, "P-0099"), (45, 80, 150, "钱七"),
+            (47, 100, 5, "崩瓷"), (51, 120, 5, "全冠"), (53, 120, 150, "3") };
+        string sql = "insert into tb_paper (zzname, zsizew, zsizeh) values ('卡>300*400', 400, 300)\n" +
+            "insert into tb_mb (mbname, zzid) values ('内返', 2)\n" +
+            "insert into tb_xmys (xmid, ztid, x, y, mbid, xmsizeh, xmsizew) values (-2, 'Code 128', 5, 5, 1, 200, 40)\n";
+        foreach (var i in items)
+            sql += $"insert into tb_xmys (xmid, ztid, size, x, y, mbid, xmsizeh, xmsizew) values ({i.Item1}, '宋体', 9, {i.Item2}, {i.Item3}, 1, 20, 140)\n";
+        TestDatabase.Execute(db, sql);
+
+        var order = new PrintOrderModel { MID = 1, OrderId = "F24050601", PayKind = "月结", CompanyNo = "GS01", OrderNo = "P-0099",
+            Product = new List<Product> { new Product { ProductName = "全冠", ProNum = "3", ProSPrice = "100", Material = "" } } };
+        var redo = new PrintInternalModel { InternalReason = "崩瓷", InternalReasonPerson = "钱七", InternalDateTime = "2024-05-10" };
+        var slip = Page.Draw(g => new GetFormwork().OrderDirect(new GetMBModel { Mbid = 1, gpi = g }, order, redo), 400, 300);
+
+        Assert.Equal("F24050601", Page.Read(slip, 0, 0, 210, 50, BarcodeFormat.CODE_128));
+        var expected = Page.Draw(g =>
+        {
+            var f = new Font("宋体", 9);
+            foreach (var i in items)
+                if (i.Item1 == 47) g.DrawString(i.Item4, f, Brushes.Black, new RectangleF(i.Item3, i.Item2, 140, 20));
+                else g.DrawString(i.Item4, f, Brushes.Black, i.Item3, i.Item2);
+        }, 400, 300);
+        foreach (var i in items)
+            Assert.True(Page.Same(slip, expected, i.Item3, i.Item2, 140, 20), "item " + i.Item1);
+    }
+}

@@ -1,0 +1,172 @@
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using Xunit;
+
+// SydeDex's designer window: papers, templates and their items, on a Drarolio.sql database.
+public class DesignerTests
+{
+    static ToolStripMenuItem Item(ToolStripMenuItem menu, string text) =>
+        menu.DropDownItems.OfType<ToolStripMenuItem>().Single(i => i.Text == text);
+
+    [Fact]
+    public void WindowOpensWithPapersTemplatesAndFieldMenus()
+    {
+        using (var d = new Designer("open", "insert into tb_mb (mbname) values ('旧模板')"))
+        {
+            Assert.Empty(d.Messages);
+            Assert.Equal(new object[] { "订单卡>100*150" }, d.Get<ComboBox>("cmd_zz").Items.Cast<object>());
+            Assert.Equal(new object[] { "旧模板" }, d.Get<ComboBox>("cmb_mb").Items.Cast<object>());
+            Assert.NotNull(Item(d.Get<ToolStripMenuItem>("QRDitem"), "订单编号"));
+            Assert.NotNull(Item(d.Get<ToolStripMenuItem>("Hospitalitem"), "业务员"));
+            Assert.NotNull(Item(d.Get<ToolStripMenuItem>("REDOitem"), "内返原因"));
+            Assert.NotNull(Item(d.Get<ToolStripMenuItem>("WFDitem"), "外返备注"));
+            Assert.NotNull(Item(d.Get<ToolStripMenuItem>("companyitem"), "公司名称"));
+            Assert.True(d.Get<Label>("lab_dr").Visible);
+        }
+    }
+
+    /// <summary>The canvas items (not PickBox's handles) by their text; barcode and rectangle by kind.</summary>
+    static Dictionary<string, Control> Items(Designer d) =>
+        d.Canvas.Controls.Cast<Control>().Where(c => c.Size != new Size(4, 4))
+            .ToDictionary(c => c.Text.StartsWith("llII") ? "条形码" : c.Text == "" ? "矩形" : c.Text);
+
+    /// <summary>Equal within tolerance, after scaling a by zoom.</summary>
+    static bool Near(Rectangle a, Rectangle b, double zoom, int tolerance) =>
+        new[] { a.X * zoom - b.X, a.Y * zoom - b.Y, a.Width * zoom - b.Width, a.Height * zoom - b.Height }.All(v => Math.Abs(v) <= tolerance);
+
+    [Fact]
+    public void TemplateWithEveryKindOfItemIsSavedReopenedAndDeleted()
+    {
+        using (var d = new Designer("save", "insert into tb_mb (mbname) values ('旧模板')"))
+        {
+            d.Get<TextBox>("txb_mbName").Text = "发货单";
+            d.Call("txb_mbName_KeyDown", null, new KeyEventArgs(Keys.Return));
+            Assert.Equal("模板名有效", d.Get<Label>("lab_secssed").Text);
+            d.Get<ComboBox>("cmd_zz").SelectedItem = "订单卡>100*150";
+            foreach (string field in new[] { "订单编号", "备注", "收模日期" })
+                Item(d.Get<ToolStripMenuItem>("QRDitem"), field).PerformClick();
+            foreach (string menu in new[] { "添加水平直线", "添加矩形", "条形码", "二维码", "自定义项目" })
+                d.Get<ToolStripMenuItem>(menu + "ToolStripMenuItem").PerformClick();
+            var items = d.Canvas.Controls.Cast<Control>().ToList();
+            for (int i = 0; i < items.Count; i++)
+                Designer.Drag(items[i], 19 * i + 19, 38 * i + 38);
+            Designer.Resize(items[1], 40, 60);          // 备注
+            Designer.Resize(items[4], 30, 20);          // the rectangle
+            d.Get<TextBox>("txb_crossH").Text = "15";   // barcode height and width in mm
+            d.Get<TextBox>("txb_crossW").Text = "40";
+            Designer.Pick(items[0]);                     // 订单编号: 8 pt bold, printed as 单号
+            d.Get<ComboBox>("cmb_zt").SelectedItem = "宋体";
+            d.Get<ComboBox>("cmb_ztsize").SelectedItem = "8";
+            d.Get<CheckBox>("ckb_jc").Checked = true;
+            d.Get<TextBox>("txb_othername").Text = "单号";
+            d.Enter("txb_othername", "txb_name_KeyPress");
+            // Here 宋体 is drawn with a substitute, whose name is not in 字体's list: picking an item
+            // clears 字体, and the font boxes and 换行 act once a font is chosen again.
+            Designer.Pick(items[1]);                     // 备注 wraps, 收模日期 gets a format
+            d.Get<ComboBox>("cmb_zt").SelectedItem = "宋体";
+            d.Get<CheckBox>("chkIsNewLine").Checked = true;
+            Designer.Pick(items[2]);
+            d.Get<ComboBox>("cmb_timeLX").SelectedItem = "YYYY年MM月DD日";
+            Designer.Pick(items[1]);                     // and 备注 picked again keeps its wrap
+            Designer.Pick(items[7]);                     // the custom item's text
+            d.Get<TextBox>("txb_othername").Text = "加急";
+            d.Enter("txb_othername", "txb_name_KeyPress");
+            var saved = Items(d).ToDictionary(p => p.Key, p => new { p.Value.Tag, p.Value.Bounds });
+            d.Get<ComboBox>("cmb_bl").SelectedItem = "150%";
+            foreach (string kind in new[] { "备注", "line", "矩形", "条形码" })
+                Assert.True(Near(saved[kind].Bounds, Items(d)[kind].Bounds, 1.5, 2), kind + Items(d)[kind].Bounds);
+            d.Click("btn_save");
+            Assert.Equal("保存成功", d.Messages.Last());
+            // Saved again after reopening, all but the custom item's placeholder size stay (a field's
+            // display name goes back to 元素, the reopened label's kind mark; no printer reads it).
+            const string rows = "select xmid, ztid, size, underline, x, y, bold, xmsizeh, xmsizew, isnewline, timeLX from tb_xmys where xmid <> -1 order by xmid";
+            string[] first = d.Rows(rows);
+            Assert.Equal(new[] { "2|单号|0|", "6|元素|0|YYYY年MM月DD日", "8|元素|1|" },
+                d.Rows("select xmid, othername, isnewline, timeLX from tb_xmys where xmid in (2, 6, 8) order by xmid"));
+
+            d.Get<ComboBox>("cmb_mb").SelectedItem = "发货单";
+            var reopened = Items(d);
+            Assert.Equal(saved.Keys.OrderBy(k => k), reopened.Keys.OrderBy(k => k));
+            foreach (var p in saved)
+            {
+                // Positions are kept in whole millimetres: up to 2 pixels of rounding.
+                Assert.Equal(p.Value.Tag, reopened[p.Key].Tag);
+                Assert.True(Near(p.Value.Bounds, reopened[p.Key].Bounds, 1, 2), p.Key + reopened[p.Key].Bounds);
+            }
+            Assert.True(reopened["订单编号"].Font.Bold);
+            Assert.Contains("加急", reopened.Keys);
+            d.Click("btn_save");
+            Assert.Equal(first, d.Rows(rows));
+
+            d.Get<ComboBox>("cmb_mb").SelectedItem = "发货单";
+            d.Click("btnDEL");
+            Assert.Empty(d.Rows("select * from tb_xmys"));
+            Assert.Equal(new object[] { "旧模板" }, d.Get<ComboBox>("cmb_mb").Items.Cast<object>());
+        }
+    }
+
+    [Fact]
+    public void ExportedTemplateImportsBesideTheOriginal()
+    {
+        using (var d = new Designer("export",
+            "insert into tb_mb (mbname, zzid, printcross, rowpicth) values ('工单', 1, 1, 1.5)",
+            "insert into tb_xmys (xmid, ztid, size, underline, x, y, bold, mbid, xmsizeh, xmsizew, othername) values (2, '宋体', 12, 1, 10, 20, 1, 1, 0, 0, '单号')",
+            "insert into tb_xmys (xmid, x, y, mbid, xmsizeh, xmsizew) values (0, 30, 5, 1, 1.5, 80)",
+            "insert into tb_xmys (xmid, ztid, x, y, mbid, xmsizeh, xmsizew) values (-2, 'Code 128', 40, 5, 1, 40, 15)"))
+        {
+            string file = Path.GetTempFileName();
+            d.Get<ComboBox>("cmb_mb").SelectedItem = "工单";
+            d.Get<SaveFileDialog>("saveFileDialog1").FileName = file;
+            d.Call("saveFileDialog1_FileOk", null, null);
+            Assert.Equal("订单卡>100*150", File.ReadLines(file).First());
+            // A file written where PrintCross is a bit column says True; the import takes both.
+            File.WriteAllText(file + "2", File.ReadAllText(file).Replace("工单|1|", "工单|True|"));
+            d.Form.DRMB(file + "2");
+            d.Get<OpenFileDialog>("openFileDialog1").FileName = file;
+            d.Call("openFileDialog1_FileOk", null, null);
+            Assert.Equal("导入成功，请重新进入窗体", d.Messages.Single());
+            Assert.True(d.Form.IsDisposed);
+            const string columns = "xmid, ztid, size, underline, x, y, bold, xmsizeh, xmsizew, othername";
+            var rows = d.Query("select mbname, " + columns + " from tb_xmys ys join tb_mb mb on ys.mbid = mb.mbid order by mb.mbid, xmid")
+                .Rows.Cast<System.Data.DataRow>().GroupBy(r => r[0], r => string.Join("|", r.ItemArray.Skip(1))).ToList();
+            Assert.Equal(new object[] { "工单", "x_工单", "x_x_工单" }, rows.Select(g => g.Key));
+            Assert.All(rows, g => Assert.Equal(rows[0], g.AsEnumerable()));
+            Assert.Equal(3, d.Rows("select * from tb_mb where printcross = 1 and rowpicth = 1.5 and zzid = 1").Length);
+        }
+    }
+
+    [Fact]
+    public void PapersComeFromTheListATypedSizeAndThePaperFile()
+    {
+        string cwd = Environment.CurrentDirectory;
+        Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "sydedex" + DateTime.Now.Ticks)).FullName;
+        try
+        {
+            using (var d = new Designer("paper"))
+            {
+                d.Get<TextBox>("txb_mbName").Text = "卡片";
+                d.Get<TextBox>("txb_zz").Text = "小卡>50*80";
+                d.Enter("txb_zz", "txb_zz_KeyPress");
+                Assert.Equal(new[] { "确定设置纸张大小?\n小卡>50*80" }, d.Messages);
+                Assert.Equal(new[] { "80|50" }, d.Rows("select zsizew, zsizeh from tb_paper where zzname = '小卡>50*80'"));
+                Assert.Contains("小卡>50*80", d.Get<ComboBox>("cmd_zz").Items.Cast<string>());
+                Size canvas = d.Canvas.Size;
+                Assert.Equal(1.6, (double)canvas.Width / canvas.Height, 1);
+
+                File.WriteAllText("纸张.txt", "TEST>10*10\r\nA5>210*148\r\n");
+                d.Click("lab_dr");
+                Assert.False(d.Get<Label>("lab_dr").Visible);
+                Assert.Equal(4, d.Rows("select * from tb_paper").Length);
+                Assert.Equal(new[] { "148|210" }, d.Rows("select zsizew, zsizeh from tb_paper where zzname = 'A5>210*148'"));
+            }
+        }
+        finally
+        {
+            Environment.CurrentDirectory = cwd;
+        }
+    }
+}

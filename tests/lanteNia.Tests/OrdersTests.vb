@@ -14,7 +14,7 @@ Public Class OrdersTests
         Return "'" & d.ToString("yyyy-MM-dd") & " " & time & "'"
     End Function
 
-    Private Shared Function OpenMain() As frmQHUpdate
+    Friend Shared Function OpenMain() As frmQHUpdate
         SqlCommandExecute("insert into braderixUser (UserName, UserPass, UserCoder) values ('heng9admin', '123456', 'LL01')")
         SqlCommandExecute("insert into braderixMeterial (MeterialName, MeterialID) values ('钴铬合金', 1001)")
         Dim main As New frmQHUpdate
@@ -25,7 +25,7 @@ Public Class OrdersTests
         Return main
     End Function
 
-    Private Shared Function Search(main As frmQHUpdate, uploaded As Boolean) As List(Of String)
+    Friend Shared Function Search(main As frmQHUpdate, uploaded As Boolean) As List(Of String)
         main.radUploaded.Checked = uploaded
         main.radUnLoad.Checked = Not uploaded
         Raise(main, "cmdSearch_Click")
@@ -46,10 +46,8 @@ Public Class OrdersTests
         Raise(main, "cmdUpdate_Click")
     End Sub
 
-    <Fact>
-    Public Sub HomeLayoutSearchesUploadsAndListsClinicsByState()
-        StartService()
-        CreateDatabase("layout0")
+    ''' <summary>Layout "0": two orders in the range (at both ends), one just before it.</summary>
+    Friend Shared Sub HomeOrders()
         SqlCommandExecute("insert into Product (Name, kind) values ('半口义齿', '活动')")
         SqlCommandExecute("insert into Product (Name, kind) values ('烤瓷牙', '固定')")
         SqlCommandExecute("insert into braderixProSet (braderixMeterialID, ProductID) values ('1001', 1)")
@@ -60,6 +58,13 @@ Public Class OrdersTests
         For Each detail As String In {"1, '半口义齿', '51', 'A1'", "1, '烤瓷牙', '11', 'A2'", "1, '烤瓷牙', '12', 'A2'", "2, '烤瓷牙', '21', 'A3'", "3, '烤瓷牙', '22', 'A3'"}
             SqlCommandExecute("insert into mdetail (MID, ToothKind, TPosition, color) values (" & detail & ")")
         Next
+    End Sub
+
+    <Fact>
+    Public Sub HomeLayoutSearchesUploadsAndListsClinicsByState()
+        StartService()
+        CreateDatabase("layout0")
+        HomeOrders()
         Using closer As New DialogCloser, main As frmQHUpdate = OpenMain()
             ' Only the clinics with not-uploaded orders in the range (the end day included) are listed.
             Assert.Equal({"北门诊所", "城东诊所"}, Clinics(main))
@@ -95,10 +100,8 @@ Public Class OrdersTests
         Assert.Equal({expected}, Search(main, True))
     End Sub
 
-    <Fact>
-    Public Sub SecondLayoutSearchesAndUploadsOrders()
-        StartService()
-        CreateDatabase("layout1", "1")
+    ''' <summary>Layout "1": the other lab program's tables, one order in the range and one after it.</summary>
+    Friend Shared Sub JxOrders()
         SqlCommandExecute("create table orders (order_id nvarchar(20) primary key, hospital nvarchar(50), doctor nvarchar(50), patient nvarchar(50), sex nvarchar(10), age int, indate datetime, preoutdate datetime, require nvarchar(200))")
         SqlCommandExecute("create table ordersdetail (order_id nvarchar(20), productid int, qty numeric(18,2), a_teeth nvarchar(20), b_teeth nvarchar(20), c_teeth nvarchar(20), d_teeth nvarchar(20))")
         SqlCommandExecute("create table products (id int, itemname nvarchar(50), itemclass nvarchar(50))")
@@ -109,6 +112,13 @@ Public Class OrdersTests
         SqlCommandExecute("insert into orders values ('J2', '南山诊所', '赵医生', '周八', '女', 28, " & Day(LastDay.AddDays(1), "00:00:00") & ", " & Day(LastDay, "00:00:00") & ", null)")
         SqlCommandExecute("insert into ordersdetail values ('J1', 1, 2, ' 12', '', '3', '')")
         SqlCommandExecute("insert into ordersdetail values ('J2', 1, 1, '1', '', '', '')")
+    End Sub
+
+    <Fact>
+    Public Sub SecondLayoutSearchesAndUploadsOrders()
+        StartService()
+        CreateDatabase("layout1", "1")
+        JxOrders()
         Using closer As New DialogCloser, main As frmQHUpdate = OpenMain()
             SearchAndUpload(main, "LL01J1|烤瓷牙|12||3||J1", "J1")
             Assert.Equal("12||3|", BradeRixWebClient.GetOrder("heng9admin", "123456", "LL01J1").Tables("OrderDet").Rows(0)("Positions"))

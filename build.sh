@@ -17,6 +17,7 @@ if [ ${#need[@]} -gt 0 ]; then
 fi
 # Mono's printing needs a printer even for a print preview: a virtual PDF printer as the default.
 pgrep -x cupsd >/dev/null || cupsd
+for i in $(seq 100); do lpstat -r 2>/dev/null | grep -q "is running" && break; sleep 0.2; done
 lpstat -d 2>/dev/null | grep -q "destination: PDF" || {
   lpadmin -p PDF -E -v cups-pdf:/ -P /usr/share/ppd/cups-pdf/CUPS-PDF_opt.ppd 2>/dev/null && lpadmin -d PDF; }
 dotnet build DentalLab.slnx -c Release -nologo -v q

@@ -15,6 +15,8 @@ if [ ${#need[@]} -gt 0 ]; then
   apt-get update -qq
   DEBIAN_FRONTEND=noninteractive apt-get install -y -qq "${need[@]}" >/dev/null
 fi
+# The font cache of fonts/fonts.conf, which names WenQuanYi Zen Hei 宋体 for the programs.
+FONTCONFIG_FILE="$PWD/fonts/fonts.conf" fc-cache -f
 # Mono's printing needs a printer even for a print preview: a virtual PDF printer as the default.
 pgrep -x cupsd >/dev/null || cupsd
 for i in $(seq 100); do lpstat -r 2>/dev/null | grep -q "is running" && break; sleep 0.2; done

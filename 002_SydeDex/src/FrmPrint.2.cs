@@ -432,7 +432,7 @@ namespace SydeDex
                                 CLS[ii] = c;
 
                             }
-                            else if (c.Text == "llIIlllllIIllIIIIllllIIIIIIllllllllIIlllllIIllIIIIllllIIIIIIllllll")//二维码
+                            else if (c.Text == BarcodeText)//二维码
                             {
                                 string[] size = c.Name.Split(Convert.ToChar('*'));
                                 h = Convert.ToSingle(size[0]);
@@ -501,7 +501,7 @@ namespace SydeDex
                 // from here.
                 peL.Name = txb_width.Text + "*" + txb_lineL.Text;
             }
-            if (peL.Text == "llIIlllllIIllIIIIllllIIIIIIllllllllIIlllllIIllIIIIllllIIIIIIllllll")
+            if (peL.Text == BarcodeText)
             {
                 h = peL.Height;
                 w = peL.Width;
@@ -720,7 +720,7 @@ namespace SydeDex
                             sqlcom.CommandText = inst;
                             sqlcom.ExecuteNonQuery();
                         }
-                        else if (c.Text == "llIIlllllIIllIIIIllllIIIIIIllllllllIIlllllIIllIIIIllllIIIIIIllllll")//二维码
+                        else if (c.Text == BarcodeText)//二维码
                         {
                             string[] size = c.Name.Split(Convert.ToChar('*'));
                             string[] size1 = c.Tag.ToString().Split(Convert.ToChar('*'));

@@ -313,10 +313,9 @@ namespace SydeDex
                     else
                     {
                         #region 条形码
-                        // This fixed text marks a label as a barcode. The width, height and code
-                        // handlers find barcodes by comparing Text to it, so every copy must match
-                        // exactly.
-                        lb[i].Text = ("llIIlllllIIllIIIIllllIIIIIIllllllllIIlllllIIllIIIIllllIIIIIIllllll");
+                        // BarcodeText marks a label as a barcode; the width, height and code
+                        // handlers find barcodes by comparing Text to it.
+                        lb[i].Text = BarcodeText;
                         Font fo = new Font(style[i][1], 12F, FontStyle.Bold);
                         lb[i].Font = fo;
                         lb[i].BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle;
@@ -547,7 +546,7 @@ namespace SydeDex
             {
                 // Every barcode on the panel shares this width. Convert.ToInt32 of a float rounds,
                 // e.g. "12.6" becomes 13.
-                if (c.Text == ("llIIlllllIIllIIIIllllIIIIIIllllllllIIlllllIIllIIIIllllIIIIIIllllll") && txb_crossW.Text != "" && txb_crossW.Text != null)
+                if (c.Text == BarcodeText && txb_crossW.Text != "" && txb_crossW.Text != null)
                 {
                     c.Width = Convert.ToInt32(InterFaceWUnit(Convert.ToInt32(Convert.ToSingle(this.txb_crossW.Text))));
                 }
@@ -559,7 +558,7 @@ namespace SydeDex
             #region  根据数字更改条形码高度
             foreach (Control c in panel.Controls)
             {
-                if (c.Text == ("llIIlllllIIllIIIIllllIIIIIIllllllllIIlllllIIllIIIIllllIIIIIIllllll") && txb_crossH.Text != "" && txb_crossH.Text != null)
+                if (c.Text == BarcodeText && txb_crossH.Text != "" && txb_crossH.Text != null)
                 {
                     c.Height = Convert.ToInt32(InterFaceHUnit(Convert.ToInt32(Convert.ToSingle(this.txb_crossH.Text))));
                 }
@@ -571,7 +570,7 @@ namespace SydeDex
             #region 改变条形码值
             foreach (Control c in panel.Controls)
             {
-                if (c.Text == ("llIIlllllIIllIIIIllllIIIIIIllllllllIIlllllIIllIIIIllllIIIIIIllllll"))
+                if (c.Text == BarcodeText)
                 {
                     c.AccessibleName = (this.cboCode.SelectedItem.ToString());
                 }

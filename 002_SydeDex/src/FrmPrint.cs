@@ -584,7 +584,7 @@ namespace SydeDex
                     labB.Tag = "0*0";
                     // Placeholder text drawn in the "Code 128" font to preview a barcode. If that
                     // font is not installed, another font is used.
-                    labB.Text = "llIIlllllIIllIIIIllllIIIIIIllllllllIIlllllIIllIIIIllllIIIIIIllllll";
+                    labB.Text = BarcodeText;
                     Font fontBarcode128 = new Font("Code 128", 12, FontStyle.Bold);
                     labB.Font = fontBarcode128;
                     labB.BorderStyle = BorderStyle.FixedSingle;

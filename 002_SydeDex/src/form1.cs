@@ -36,6 +36,8 @@ namespace SydeDex
         public static PictureBox pbE = new PictureBox();
         private static Label peL = new Label();
         private static string linename = "";
+        // Text of a barcode placeholder on the canvas; handlers find barcodes by it.
+        private const string BarcodeText = "llIIlllllIIllIIIIllllIIIIIIllllllllIIlllllIIllIIIIllllIIIIIIllllll";
         #endregion
         
     }

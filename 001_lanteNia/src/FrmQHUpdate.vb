@@ -342,7 +342,7 @@ Public Class frmQHUpdate
 
         Dim dt As DataTable
         ' Clinics are ordered by their lowest order number, newest first, and capped at 120.
-        dt = GetDataResult("select distinct top 120 SetHosptotal.hosptotal,min(systemNumber) from SetHosptotal,Ycdj  where SetHosptotal.yybh = Ycdj.yybh and jjrq>='" + sDate + "' and jjrq<='" + eDate + "' and  systemnumber in (select orderno from orderdetail where category in (select distinct Productid from braderixProSet))   group by SetHosptotal.hosptotal order by min(systemNumber) desc")
+        dt = GetDataResult("select distinct top 120 SetHosptotal.hosptotal,min(systemNumber) from SetHosptotal,Ycdj  where SetHosptotal.yybh = Ycdj.yybh and jjrq>='" + sDate + "' and jjrq<='" + eDate + "' and  systemnumber in (select orderno from orderdetail where category in (select distinct Productid from braderixProSet)) and systemnumber " + IIf(radUnLoad.Checked, "not ", "") + "in (select mid from lanteNiaID)   group by SetHosptotal.hosptotal order by min(systemNumber) desc")
         cblHospital.DataSource = Nothing
         Application.DoEvents()
         cblHospital.DataSource = dt
@@ -730,8 +730,12 @@ Public Class frmQHUpdate
                 Exit Sub
             End If
             strPrintKind = "one"
-            ' Throws when there is no current row; the catch shows the message.
+            ' Throws when there is no current row; the catch shows the message. The card starts at
+            ' the first row with the current row's card number.
             intPrintCount = dgvContent.CurrentRow.Index
+            While intPrintCount > 0 AndAlso dgvContent.Rows(intPrintCount - 1).Cells(0).Value = dgvContent.Rows(intPrintCount).Cells(0).Value
+                intPrintCount -= 1
+            End While
 
             Call PdocPagesize()
             Call PrintCheck()
@@ -746,9 +750,10 @@ Public Class frmQHUpdate
     ''' </summary>
     Private Sub Pdoc_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles Pdoc.PrintPage
         Try
+            Dim intCardRow As Integer = intPrintCount
             Call PrintOrder(e.Graphics, intPrintCount)
             If strPrintKind = "one" Then
-                intPrintCount = dgvContent.CurrentRow.Index
+                intPrintCount = intCardRow
                 e.HasMorePages = False
             Else
                 ' RowCount - 1 is the blank new row, so reaching it means every card has been

@@ -30,6 +30,13 @@ Public Class CardTests
         Return reader.Decode(card)
     End Function
 
+    Private Shared Function Png(page As Bitmap) As Byte()
+        Using stream As New IO.MemoryStream
+            page.Save(stream, Imaging.ImageFormat.Png)
+            Return stream.ToArray()
+        End Using
+    End Function
+
     <Fact>
     Public Sub EveryCardOrTheCurrentOnePrintsWithItsBarcodeAndFields()
         StartService()
@@ -54,7 +61,11 @@ Public Class CardTests
             main.dgvContent.CurrentCell = main.dgvContent.Rows(2).Cells(0)
             Raise(main, "tsmPrint_Click")
             Assert.Equal({"LL01A2"}, Pages(main).Select(Function(c) Barcode(c).Text))
-            Assert.Equal({"PrintPreviewDialog1", "PrintPreviewDialog1"}, closer.Messages)
+            ' From a card's second row the menu prints the whole card, the page 打印卡片 printed.
+            main.dgvContent.CurrentCell = main.dgvContent.Rows(1).Cells(0)
+            Raise(main, "tsmPrint_Click")
+            Assert.Equal(Png(cards(0)), Png(Pages(main).Single()))
+            Assert.Equal({"PrintPreviewDialog1", "PrintPreviewDialog1", "PrintPreviewDialog1"}, closer.Messages)
         End Using
     End Sub
 

@@ -26,8 +26,8 @@ Public Class OrdersTests
     End Function
 
     Friend Shared Function Search(main As frmQHUpdate, uploaded As Boolean) As List(Of String)
-        main.radUploaded.Checked = uploaded
-        main.radUnLoad.Checked = Not uploaded
+        ' As a click does, the chosen button is checked first and the other then unchecked.
+        If uploaded Then main.radUploaded.Checked = True Else main.radUnLoad.Checked = True
         Raise(main, "cmdSearch_Click")
         Dim rows As New List(Of String)
         For i As Integer = 0 To main.dgvContent.Rows.Count - 2
@@ -144,7 +144,14 @@ Public Class OrdersTests
         SqlCommandExecute("insert into orderdetail values (7, 5, 1, '10000000100000000000000000000000')")
         SqlCommandExecute("insert into orderdetail values (8, 5, 1, '10000000000000000000000000000000')")
         Using closer As New DialogCloser, main As frmQHUpdate = OpenMain()
+            ' The clinic list follows the upload state: 北湖诊所 has one order in the range.
+            Assert.Equal({"北湖诊所"}, Clinics(main))
+            main.radUploaded.Checked = True
+            Assert.Empty(main.cblHospital.Items)
             SearchAndUpload(main, "LL01X7|全瓷冠|10000000100000000000000000000000|7", "7")
+            Assert.Equal({"北湖诊所"}, Clinics(main))
+            Search(main, False)
+            Assert.Empty(main.cblHospital.Items)
             Assert.Equal("8|1||", BradeRixWebClient.GetOrder("heng9admin", "123456", "LL01X7").Tables("OrderDet").Rows(0)("Positions"))
             Assert.Empty(closer.Messages)
         End Using

@@ -238,7 +238,7 @@ namespace DentalLibrary
             }
             return one;
         }
-        private string CtoEn(int M)
+        internal static string CtoEn(int M)
         {
             // Index 0 is unused so that month numbers 1..12 map directly. September is abbreviated
             // to four letters.
@@ -2682,7 +2682,7 @@ namespace DentalLibrary
                 //如果有数据
                 if (dtput.Rows.Count > 0)
                 {
-                    if (dtput.Rows[dtput.Rows.Count - 1][0] != null)
+                    if (dtput.Rows[dtput.Rows.Count - 1][0] != DBNull.Value)
                     {
                         //判断最后一条材料字符是否和系统日期相等
 

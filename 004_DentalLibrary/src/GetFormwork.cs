@@ -747,8 +747,9 @@ namespace DentalLibrary
         /// </summary>
         private string TimeLX(string oldTime, GetMBModel Gmb)
         {
-            // The time string must parse as a date, otherwise this throws. Parts are not
-            // zero-padded: month 3 day 7 in "MM-DD" gives "3-7".
+            // The time string must parse as a date, otherwise this throws. In the first five
+            // formats parts are not zero-padded: month 3 day 7 in "MM-DD" gives "3-7". The others
+            // print as ClassAddControl's timelx does.
             DateTime t = Convert.ToDateTime(oldTime);
 
 
@@ -774,6 +775,39 @@ namespace DentalLibrary
                 case "YYYY-MM"://年月
                     Time = t.Year + "-" + t.Month;
                     break;
+                case "YYYY/MM/DD":
+                    Time = t.Year + t.ToString("'/'MM'/'dd");
+                    break;
+                case "YYYY年MM月DD日":
+                    Time = t.Year + "年" + t.Month + "月" + t.Day + "日";
+                    break;
+                case "MM/DD/YYYY":
+                    Time = t.ToString("MM'/'dd'/'") + t.Year;
+                    break;
+                case "DD-MM-YYYY":
+                    Time = t.ToString("dd-MM-") + t.Year;
+                    break;
+                case "DD/MM/YYYY":
+                    Time = t.ToString("dd'/'MM'/'") + t.Year;
+                    break;
+                case "YYYYMMDD":
+                    Time = t.Year + t.ToString("MMdd");
+                    break;
+                case "YYMMDD":
+                    Time = t.Year.ToString().Substring(2) + t.ToString("MMdd");
+                    break;
+                case "DD-英文月份-YYYY":
+                    Time = t.ToString("dd-") + ClassAddControl.CtoEn(t.Month) + "-" + t.Year;
+                    break;
+                case "DD/英文月份/YYYY":
+                    Time = t.ToString("dd'/'") + ClassAddControl.CtoEn(t.Month) + "/" + t.Year;
+                    break;
+                case "英文月份-DD-YYYY":
+                    Time = ClassAddControl.CtoEn(t.Month) + t.ToString("-dd-") + t.Year;
+                    break;
+                case "英文月份/DD/YYYY":
+                    Time = ClassAddControl.CtoEn(t.Month) + t.ToString("'/'dd'/'") + t.Year;
+                    break;
 
             }
             return Time;
@@ -785,17 +819,17 @@ namespace DentalLibrary
         {
 
             // Picks the real or quoted unit price into Gmb.UPrice and sets the product's subtotal
-            // to price × quantity, e.g. 120 × 3 → "360". Any other price type leaves both as they
+            // to price × quantity, e.g. 120.1 × 3 → "360.3". Any other price type leaves both as they
             // were, so the previous product's unit price would be reused.
             switch (Gmb.PriceLX)
             {
                 case "实价":
                     Gmb.UPrice = POrder.Product[i].ProSPrice;
-                    POrder.Product[i].SmallCount = Convert.ToString(Convert.ToSingle(POrder.Product[i].ProSPrice) * Convert.ToDouble(POrder.Product[i].ProNum));
+                    POrder.Product[i].SmallCount = Convert.ToString(Convert.ToDouble(POrder.Product[i].ProSPrice) * Convert.ToDouble(POrder.Product[i].ProNum));
                     break;
                 case "报价":
                     Gmb.UPrice = POrder.Product[i].ProBPrice;
-                    POrder.Product[i].SmallCount = Convert.ToString(Convert.ToSingle(POrder.Product[i].ProBPrice) * Convert.ToDouble(POrder.Product[i].ProNum));
+                    POrder.Product[i].SmallCount = Convert.ToString(Convert.ToDouble(POrder.Product[i].ProBPrice) * Convert.ToDouble(POrder.Product[i].ProNum));
                     break;
                 default: break;
             }
@@ -954,10 +988,6 @@ namespace DentalLibrary
             List<int> array2 = new List<int>();
             List<int> array3 = new List<int>();
             List<int> array4 = new List<int>();
-            array1.Sort();
-            array2.Sort();
-            array3.Sort();
-            array4.Sort();
 
             string shangye = "";
             string xiaye = "";
@@ -970,17 +1000,13 @@ namespace DentalLibrary
                     switch (num / 10)
                     {
                         case 1:
-                            // Quadrants 1 and 4 are gathered as lists and sorted descending below.
-                            // Quadrants 2 and 3 are appended to kk/mm in input order and are never
-                            // sorted.
+                            // Quadrants 1 and 4 are sorted descending below, 2 and 3 ascending.
                             array1.Add(num % 10);
                             break;
                         case 2:
-                            kk = kk + (num % 10);
                             array2.Add(num % 10);
                             break;
                         case 3:
-                            mm = mm + (num % 10);
                             array3.Add(num % 10);
                             break;
                         case 4:
@@ -998,6 +1024,12 @@ namespace DentalLibrary
                     }
                 }
             }
+            array1.Sort();
+            array2.Sort();
+            array3.Sort();
+            array4.Sort();
+            kk = string.Concat(array2);
+            mm = string.Concat(array3);
             ///获取排序好的牙齿排序
             jj = toothposition(array1);
             nn = toothposition(array4);

@@ -40,12 +40,24 @@ namespace SqlStandIn
             }
             var bq = (BinaryQueryExpression)q;
             List<Col> c2;
-            string a = Part(bq.FirstQueryExpression, outer, out cols, aliasAll);
-            string b = Part(bq.SecondQueryExpression, outer, out c2, false);
-            for (int i = 0; i < cols.Count && i < c2.Count; i++) cols[i] = new Col(cols[i].Name, TType.Max(cols[i].T, c2[i].T));
+            string a = Part(bq.FirstQueryExpression, outer, out cols, true);
+            string b = Part(bq.SecondQueryExpression, outer, out c2, true);
+            var ts = cols.Select((c, i) => i < c2.Count ? TType.Max(c.T, c2[i].T) : c.T).ToList();
+            // As in SQL Server, each column takes the type of higher precedence and every branch's
+            // values are converted to it (text '21' beside an int becomes 21).
+            a = Branch(a, cols, ts, aliasAll ? null : cols);
+            b = Branch(b, c2, ts, null);
+            cols = cols.Select((c, i) => new Col(c.Name, ts[i])).ToList();
             string op = bq.BinaryQueryExpressionType == BinaryQueryExpressionType.Union ? (bq.All ? " UNION ALL " : " UNION ")
                 : bq.BinaryQueryExpressionType == BinaryQueryExpressionType.Except ? " EXCEPT " : " INTERSECT ";
             return Order(q, a + op + b, cols, outer, true);
+        }
+
+        // A branch translated with columns c0, c1, ... read and converted to the union's types.
+        string Branch(string sql, List<Col> cols, List<TType> ts, List<Col> names)
+        {
+            return "SELECT " + string.Join(", ", cols.Select((c, i) => (i < ts.Count && c.T.K != TK.Unknown ? Conv(Q("c" + i), c.T, ts[i]) : Q("c" + i))
+                + " AS " + Q(names != null ? names[i].Name : "c" + i))) + " FROM (" + sql + ")";
         }
 
         string Part(QueryExpression q, Scope outer, out List<Col> cols, bool aliasAll)

@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.Drawing.Printing;
+using System.Linq;
 using System.Reflection;
 using DentalLibrary;
 using Xunit;
@@ -213,6 +214,19 @@ update tb_mb set howmanytoothkind = 1
         Assert.True(Page.Ink(Page.Card(c, out more, 400, 300), 20, 20, 120, 80) && !more);
         Assert.Equal(new[] { "1", "2" }, c.MidList);
         Assert.Equal(1, c.HowManytooth(1));
+    }
+
+    [Fact]
+    public void FirstBatchNumbersOfTheDayCountFrom0001()
+    {
+        string db = TestDatabase.Create("card_batch");
+        TestDatabase.Execute(db, Order.Replace("'202301010001'", "null") +
+            "\ninsert into mechanic (FactureNo, HName, InputDate) values ('F2', '和平医院', '2024-05-06')\n" +
+            "insert into mdetail (MID, ToothKind, TPosition) values (2, '全冠', '11')\n" + Item(1, 32, 20, 20));
+        Page.Card(Engine(1, "1"), out _, 400, 300);
+        Page.Card(Engine(1, "2"), out _, 400, 300);
+        string today = DateTime.Now.ToString("yyyyMMdd");
+        Assert.Equal(new[] { today + "0001", today + "0002" }, new[] { 1, 2 }.Select(id => new ClassSQL().GetFirst("select Material from mechanic where id = " + id)));
     }
 
     [Fact]

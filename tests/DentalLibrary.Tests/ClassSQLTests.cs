@@ -16,19 +16,20 @@ public class ClassSQLTests
         sql.getsqlcom("insert into tb_paper (zzname, zsizew, zsizeh) values ('A4>297*210', 210, 297)");
         sql.getsqlcom("insert into mdetail (MID, ToothKind, TPosition) values (7, '烤瓷牙', '12')");
         sql.getsqlcom("insert into mdetail (MID, ToothKind, TPosition) values (7, '烤瓷牙', '11')");
-        sql.getsqlcom("insert into mdetail (MID, ToothKind, TPosition) values (7, '全冠', '36')");
+        sql.getsqlcom("insert into mdetail (MID, ToothKind, TPosition) values (7, '全冠', '34')");
         sql.getsqlcom("insert into BridgeAndLost (mid, kind, proname, start) values (7, 1, '全冠', 35)");
 
         Assert.Equal("A4>297*210", sql.GetFirst("select zzname from tb_paper where zsizew=210"));
         Assert.Equal("", sql.GetFirst("select zzname from tb_paper where zsizew=1"));
-        Assert.Equal("11,12,36", sql.GetFirst("select TPosition from mdetail order by TPosition", 1));
+        Assert.Equal("11,12,34", sql.GetFirst("select TPosition from mdetail order by TPosition", 1));
         Assert.Equal("0", sql.GetFirst("select TPosition from mdetail where MID=8", 1));
         Assert.Equal(2, sql.getDataSet("select * from tb_paper", "tb_paper").Tables["tb_paper"].Rows.Count);
         Assert.Equal(3, sql.getDt("select * from mdetail").Rows.Count);
         using (SqlDataReader reader = sql.gettable("select mbid from tb_mb"))
             Assert.False(reader.HasRows);
-        // Positions of the chosen products with their lost teeth, by product (pinyin order) then position.
-        Assert.Equal("11,12,35,36", sql.GetSumPos(7, "'全冠','烤瓷牙'"));
+        // Positions of the chosen products with their lost teeth, by product (pinyin order) then
+        // position: the lost tooth 35 (an int) and the text 34 sort as numbers.
+        Assert.Equal("11,12,34,35", sql.GetSumPos(7, "'全冠','烤瓷牙'"));
 
         ComboBox papers = new ComboBox();
         sql.cmbAdd(papers, "tb_paper", 2);

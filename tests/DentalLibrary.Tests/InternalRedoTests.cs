@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 using System.Drawing;
 using DentalLibrary;
@@ -39,5 +40,31 @@ public class InternalRedoTests
         }, 400, 300);
         foreach (var i in items)
             Assert.True(Page.Same(slip, expected, i.Item3, i.Item2, 140, 20), "item " + i.Item1);
+    }
+
+    [Fact]
+    public void CardPrintsTheDesignersDateFormatExactSubtotalAndSortedChart()
+    {
+        string db = TestDatabase.Create("card_formats");
+        TestDatabase.Execute(db, "insert into tb_paper (zzname, zsizew, zsizeh) values ('卡>300*400', 400, 300)\n" +
+            "insert into tb_mb (mbname, zzid, timelx) values ('卡', 2, 'YYYY年MM月DD日')\n" +
+            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (6, '宋体', 9, 20, 5, 1)\n" +
+            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (37, '宋体', 9, 20, 150, 1)\n" +
+            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (38, '宋体', 14, 80, 100, 1)");
+        Func<string[], Bitmap> card = teeth => Page.Draw(g => new GetFormwork().OrderDirect(new GetMBModel { Mbid = 1, gpi = g },
+            new PrintOrderModel { AcceptDate = "2024-05-06 09:00", Product = new List<Product> { new Product {
+                ProductName = "全冠", ProNum = "3", ProSPrice = "120.1", Material = "", TPosition = teeth, Lost = new[] { "22" } } } },
+            new PrintInternalModel()), 400, 300);
+        var page = card(new[] { "21", "23" });
+        var expected = Page.Draw(g =>
+        {
+            var f = new Font("宋体", 9);
+            g.DrawString("2024年5月6日", f, Brushes.Black, 5, 20);
+            g.DrawString("360.3", f, Brushes.Black, 150, 20);
+        }, 400, 300);
+        Assert.True(Page.Same(page, expected, 5, 20, 100, 10), "date");
+        Assert.True(Page.Same(page, expected, 150, 20, 100, 10), "subtotal");
+        // Quadrant 2 reads 1 2 3 whatever order the positions come in, the lost tooth in its place.
+        Assert.True(Page.Same(page, card(new[] { "23", "21", "22" }), 50, 70, 200, 40), "chart");
     }
 }

@@ -9,6 +9,7 @@ command -v xvfb-run >/dev/null || need+=(xvfb xauth)
 [ -e /usr/lib/libgdiplus.so ] || [ -e /usr/lib/x86_64-linux-gnu/libgdiplus.so.0 ] || need+=(libgdiplus)
 fc-list 2>/dev/null | grep -qi "WenQuanYi Zen Hei" || need+=(fonts-wqy-zenhei)
 command -v xdg-open >/dev/null || need+=(xdg-utils)   # SydeDex's 帮助 opens its help file with it
+[ -e /usr/lib/x86_64-linux-gnu/libXtst.so.6 ] || need+=(libxtst6)   # the tests' real pointer drags (XTest)
 command -v cupsd >/dev/null || need+=(cups)
 [ -e /usr/share/ppd/cups-pdf/CUPS-PDF_opt.ppd ] || need+=(printer-driver-cups-pdf)
 if [ ${#need[@]} -gt 0 ]; then

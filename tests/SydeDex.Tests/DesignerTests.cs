@@ -54,8 +54,10 @@ public class DesignerTests
             var items = d.Canvas.Controls.Cast<Control>().ToList();
             for (int i = 0; i < items.Count; i++)
                 Designer.Drag(items[i], 19 * i + 19, 38 * i + 38);
-            Designer.Resize(items[1], 40, 60);          // 备注
-            Designer.Resize(items[4], 30, 20);          // the rectangle
+            Designer.Resize(items[1], 10, 5);           // 备注, 100 by 23
+            Designer.Resize(items[4], 10, 10);          // the rectangle, 100 by 50
+            Assert.Equal(new Size(110, 28), items[1].Size);
+            Assert.Equal(new Size(110, 60), items[4].Size);
             d.Get<TextBox>("txb_crossH").Text = "15";   // barcode height and width in mm
             d.Get<TextBox>("txb_crossW").Text = "40";
             Designer.Pick(items[0]);                     // 订单编号: 8 pt bold, printed as 单号

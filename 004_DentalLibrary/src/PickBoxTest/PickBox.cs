@@ -193,9 +193,11 @@ namespace PickBoxTest
         /// <param name="e"></param>
         private void lbl_MouseDown(object sender, MouseEventArgs e)
         {
-            // The start bounds are kept because e.X and e.Y in lbl_MouseMove are relative to the
-            // handle, and each move adds them to these values.
+            // The start bounds and the pointer's screen position are kept: each move adds the
+            // distance the pointer has moved since this press to these values.
             dragging = true;
+            startx = Control.MousePosition.X;
+            starty = Control.MousePosition.Y;
             startl = m_control.Left;
             startt = m_control.Top;
             startw = m_control.Width;
@@ -217,6 +219,9 @@ namespace PickBoxTest
             {
 
                 Label lbl = (Label)sender;
+                // e.X and e.Y become that distance: the handle is hidden now, and under Mono the
+                // event's own coordinates are then no longer relative to it.
+                e = new MouseEventArgs(e.Button, e.Clicks, Control.MousePosition.X - startx, Control.MousePosition.Y - starty, e.Delta);
 
                 //-- Each label has a unique tabIndex to identify itself, top-left to bottom-left clockwise
                 //-- With each move event recalc the new size using the start* and the e.X(Y) offsets from current position

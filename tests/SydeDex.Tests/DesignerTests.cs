@@ -60,14 +60,12 @@ public class DesignerTests
             Assert.Equal(new Size(110, 60), items[4].Size);
             d.Get<TextBox>("txb_crossH").Text = "15";   // barcode height and width in mm
             d.Get<TextBox>("txb_crossW").Text = "40";
-            Designer.Pick(items[0]);                     // 订单编号: 8 pt bold, printed as 单号
-            d.Get<ComboBox>("cmb_zt").SelectedItem = "宋体";
+            Designer.Pick(items[0]);                     // 订单编号: 黑体 8 pt bold, printed as 单号
+            d.Get<ComboBox>("cmb_zt").SelectedItem = "黑体";
             d.Get<ComboBox>("cmb_ztsize").SelectedItem = "8";
             d.Get<CheckBox>("ckb_jc").Checked = true;
             d.Get<TextBox>("txb_othername").Text = "单号";
             d.Enter("txb_othername", "txb_name_KeyPress");
-            // Here 宋体 is drawn with a substitute, whose name is not in 字体's list: picking an item
-            // clears 字体, and the font boxes and 换行 act once a font is chosen again.
             Designer.Pick(items[1]);                     // 备注 wraps, 收模日期 gets a format
             d.Get<ComboBox>("cmb_zt").SelectedItem = "宋体";
             d.Get<CheckBox>("chkIsNewLine").Checked = true;
@@ -100,6 +98,8 @@ public class DesignerTests
                 Assert.True(Near(p.Value.Bounds, reopened[p.Key].Bounds, 1, 2), p.Key + reopened[p.Key].Bounds);
             }
             Assert.True(reopened["订单编号"].Font.Bold);
+            Designer.Pick(reopened["订单编号"]);
+            Assert.Equal("黑体", d.Get<ComboBox>("cmb_zt").SelectedItem);
             Assert.Contains("加急", reopened.Keys);
             d.Click("btn_save");
             Assert.Equal(first, d.Rows(rows));

@@ -2,8 +2,6 @@ using System;
 using System.Drawing;
 using System.Linq;
 using System.Reflection;
-using System.Runtime.InteropServices;
-using System.Threading;
 using System.Windows.Forms;
 using PickBoxTest;
 using Xunit;
@@ -28,31 +26,6 @@ public class PickBoxTests : IDisposable
         typeof(Control).GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(c, new object[] { e });
 
     static MouseEventArgs At(int x, int y) => new MouseEventArgs(MouseButtons.Left, 1, x, y, 0);
-
-    [DllImport("libX11.so.6")] static extern IntPtr XOpenDisplay(string name);
-    [DllImport("libX11.so.6")] static extern int XSync(IntPtr display, bool discard);
-    [DllImport("libX11.so.6")] static extern int XCloseDisplay(IntPtr display);
-    [DllImport("libXtst.so.6")] static extern int XTestFakeMotionEvent(IntPtr display, int screen, int x, int y, ulong delay);
-    [DllImport("libXtst.so.6")] static extern int XTestFakeButtonEvent(IntPtr display, uint button, bool press, ulong delay);
-
-    /// <summary>Presses the real pointer (XTest) in the middle of c's client area, moves it by dx, dy and releases it.</summary>
-    static void PointerDrag(Control c, int dx, int dy)
-    {
-        IntPtr x = XOpenDisplay(null);
-        Point p = c.PointToScreen(new Point(c.ClientSize.Width / 2, c.ClientSize.Height / 2));
-        Handle(x, XTestFakeMotionEvent(x, -1, p.X, p.Y, 0));
-        Handle(x, XTestFakeButtonEvent(x, 1, true, 0));
-        Handle(x, XTestFakeMotionEvent(x, -1, p.X + dx, p.Y + dy, 0));
-        Handle(x, XTestFakeButtonEvent(x, 1, false, 0));
-        XCloseDisplay(x);
-    }
-
-    /// <summary>Waits for the X server to send the event on and lets the window handle it.</summary>
-    static void Handle(IntPtr display, int sent)
-    {
-        XSync(display, false);
-        for (int i = 0; i < 5; i++) { Thread.Sleep(20); Application.DoEvents(); }
-    }
 
     Label[] Handles() => form.Controls.OfType<Label>().Where(l => l != target).OrderBy(l => l.TabIndex).ToArray();
 
@@ -85,11 +58,11 @@ public class PickBoxTests : IDisposable
     public void HandleDragsResizeAndKeepTheOppositeEdge()
     {
         var h = Handles();
-        PointerDrag(h[4], 15, 10);
+        Pointer.Drag(h[4], 15, 10);
         Assert.Equal(new Rectangle(100, 50, 75, 30), target.Bounds);
 
         // Top-left: right edge (175) and bottom edge (80) stay where they are.
-        PointerDrag(h[0], 10, 5);
+        Pointer.Drag(h[0], 10, 5);
         Assert.Equal(new Rectangle(110, 55, 65, 25), target.Bounds);
         Assert.Equal(new Point(107, 52), h[0].Location);
     }

@@ -7,7 +7,6 @@ using System.Data.SqlClient;
 using System.Drawing;
 using System.Linq;
 using System.Reflection;
-using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using SydeDex;
 
@@ -79,32 +78,13 @@ public sealed class Designer : IDisposable
         Raise(c, "OnMouseUp", At(1, 1));
     }
 
-    [DllImport("libX11.so.6")] static extern IntPtr XOpenDisplay(string name);
-    [DllImport("libX11.so.6")] static extern int XSync(IntPtr display, bool discard);
-    [DllImport("libX11.so.6")] static extern int XCloseDisplay(IntPtr display);
-    [DllImport("libXtst.so.6")] static extern int XTestFakeMotionEvent(IntPtr display, int screen, int x, int y, ulong delay);
-    [DllImport("libXtst.so.6")] static extern int XTestFakeButtonEvent(IntPtr display, uint button, bool press, ulong delay);
-
     /// <summary>Drags the picked item's bottom-right PickBox handle by dx, dy with the real pointer (XTest).</summary>
     public static void Resize(Control c, int dx, int dy)
     {
         Pick(c);
         Label corner = c.Parent.Controls.OfType<Label>().Single(l => l.Size == new Size(4, 4) && l.TabIndex == 4);
         if (!corner.Visible) Pick(c);   // every other release hides the handles (PickBox.ISFirstUp), as for a user
-        IntPtr x = XOpenDisplay(null);
-        Point p = corner.PointToScreen(new Point(corner.ClientSize.Width / 2, corner.ClientSize.Height / 2));
-        Handle(x, XTestFakeMotionEvent(x, -1, p.X, p.Y, 0));
-        Handle(x, XTestFakeButtonEvent(x, 1, true, 0));
-        Handle(x, XTestFakeMotionEvent(x, -1, p.X + dx, p.Y + dy, 0));
-        Handle(x, XTestFakeButtonEvent(x, 1, false, 0));
-        XCloseDisplay(x);
-    }
-
-    /// <summary>Waits for the X server to send the event on and lets the window handle it.</summary>
-    static void Handle(IntPtr display, int sent)
-    {
-        XSync(display, false);
-        for (int i = 0; i < 5; i++) { System.Threading.Thread.Sleep(20); Application.DoEvents(); }
+        Pointer.Drag(corner, dx, dy);
     }
 
     public void Dispose()

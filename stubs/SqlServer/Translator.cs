@@ -45,19 +45,20 @@ namespace SqlStandIn
             var ts = cols.Select((c, i) => i < c2.Count ? TType.Max(c.T, c2[i].T) : c.T).ToList();
             // As in SQL Server, each column takes the type of higher precedence and every branch's
             // values are converted to it (text '21' beside an int becomes 21).
-            a = Branch(a, cols, ts, aliasAll ? null : cols);
-            b = Branch(b, c2, ts, null);
+            a = Branch(a, cols, ts, !aliasAll);
+            b = Branch(b, c2, ts, false);
             cols = cols.Select((c, i) => new Col(c.Name, ts[i])).ToList();
             string op = bq.BinaryQueryExpressionType == BinaryQueryExpressionType.Union ? (bq.All ? " UNION ALL " : " UNION ")
                 : bq.BinaryQueryExpressionType == BinaryQueryExpressionType.Except ? " EXCEPT " : " INTERSECT ";
             return Order(q, a + op + b, cols, outer, true);
         }
 
-        // A branch translated with columns c0, c1, ... read and converted to the union's types.
-        string Branch(string sql, List<Col> cols, List<TType> ts, List<Col> names)
+        // A branch translated with columns c0, c1, ... read and converted to the union's types,
+        // under their own names or again as c0, c1, ...
+        string Branch(string sql, List<Col> cols, List<TType> ts, bool keepNames)
         {
             return "SELECT " + string.Join(", ", cols.Select((c, i) => (i < ts.Count && c.T.K != TK.Unknown ? Conv(Q("c" + i), c.T, ts[i]) : Q("c" + i))
-                + " AS " + Q(names != null ? names[i].Name : "c" + i))) + " FROM (" + sql + ")";
+                + " AS " + Q(keepNames ? c.Name : "c" + i))) + " FROM (" + sql + ")";
         }
 
         string Part(QueryExpression q, Scope outer, out List<Col> cols, bool aliasAll)

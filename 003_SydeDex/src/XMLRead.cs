@@ -124,16 +124,16 @@ namespace SydeDex
                     case "isRemember":
                         xe.InnerText = isRemember;
                         break;
-                    case "server":
+                    case "SName":
                         xe.InnerText = server;
                         break;
-                    case "datasource":
+                    case "DBName":
                         xe.InnerText = database;
                         break;
-                    case "uid":
+                    case "DBUser":
                         node.InnerText = Suid;
                         break;
-                    case "pwd":
+                    case "DBPass":
                         node.InnerText = Spwd;
                         break;
                     case "username":

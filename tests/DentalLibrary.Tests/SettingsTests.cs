@@ -1,10 +1,12 @@
 using System;
 using System.IO;
 using DentalLibrary.current;
+using SydeDex;
 using Xunit;
 
 // Settings reads and writes config.xml in the current directory; each test runs in a temp
-// directory holding a copy of the config.xml the library ships beside itself.
+// directory holding a copy of the config.xml the library ships beside itself (and, for XMLRead,
+// a regedit.xml of its own).
 public class SettingsTests : IDisposable
 {
     readonly string oldDir = Environment.CurrentDirectory;
@@ -45,5 +47,20 @@ public class SettingsTests : IDisposable
         Settings.setOrderExportSettings("40,1");
         Assert.Equal("1,2,3", Settings.getOrderSearchSettings());
         Assert.Equal("1,2,3", Settings.getOrderExportSettings());
+    }
+
+    [Fact]
+    public void WriteXmlSavesTheServerAndLoginThatXmlWAndRReads()
+    {
+        File.WriteAllText("regedit.xml", "<?xml version=\"1.0\" encoding=\"utf-8\"?>\n<item>\n  <isRemember /><username /><uPwd />\n" +
+            "  <SName>old</SName>\n  <DBName>old</DBName>\n  <DBUser>old</DBUser>\n  <DBPass>old</DBPass>\n</item>\n");
+        XMLRead.server = "127.0.0.1,1433";
+        XMLRead.database = "lab";
+        XMLRead.Suid = "sa";
+        XMLRead.Spwd = "123";
+        new XMLRead().writeXML("regedit.xml");
+
+        new XMLRead().xmlWAndR("regedit.xml");
+        Assert.Equal("server=127.0.0.1,1433;database=lab;uid=sa;pwd=123;", XMLRead.SQLconn_str);
     }
 }

@@ -13,22 +13,50 @@ namespace CALRONOR.BradeRix.WebClient
         /// </summary>
         public static string UploadOrder(string userId, string password, DataSet orderDataSet)
         {
-            // The client is never closed or disposed here, so its channel stays open until it is
-            // collected.
             BradeRixServiceReference.BradeRixServiceSoapClient client = new BradeRixServiceReference.BradeRixServiceSoapClient();
-            return client.UploadOrder(userId, password, orderDataSet);
+            try
+            {
+                string result = client.UploadOrder(userId, password, orderDataSet);
+                client.Close();
+                return result;
+            }
+            catch
+            {
+                client.Abort();
+                throw;
+            }
         }
 
         public static string GetMsgBalance(string userId, string password)
         {
             BradeRixServiceReference.BradeRixServiceSoapClient client = new BradeRixServiceReference.BradeRixServiceSoapClient();
-            return client.GetMsgBalance(userId, password);
+            try
+            {
+                string result = client.GetMsgBalance(userId, password);
+                client.Close();
+                return result;
+            }
+            catch
+            {
+                client.Abort();
+                throw;
+            }
         }
 
         public static DataSet GetOrder(string userId, string password, string billCode)
         {
             BradeRixServiceReference.BradeRixServiceSoapClient client = new BradeRixServiceReference.BradeRixServiceSoapClient();
-            return client.GetOrder(userId, password, billCode);
+            try
+            {
+                DataSet result = client.GetOrder(userId, password, billCode);
+                client.Close();
+                return result;
+            }
+            catch
+            {
+                client.Abort();
+                throw;
+            }
         }
 
         /// <summary>
@@ -38,25 +66,65 @@ namespace CALRONOR.BradeRix.WebClient
         public static string Authentication(string userId, string password)
         {
             BradeRixServiceReference.BradeRixServiceSoapClient client = new BradeRixServiceReference.BradeRixServiceSoapClient();
-            return client.Authentication(userId, password);
+            try
+            {
+                string result = client.Authentication(userId, password);
+                client.Close();
+                return result;
+            }
+            catch
+            {
+                client.Abort();
+                throw;
+            }
         }
 
         public static DataTable GetToothMaterialInfo(string userId, string password)
         {
             BradeRixServiceReference.BradeRixServiceSoapClient client = new BradeRixServiceReference.BradeRixServiceSoapClient();
-            return client.GetToothMaterialInfo(userId, password);
+            try
+            {
+                DataTable result = client.GetToothMaterialInfo(userId, password);
+                client.Close();
+                return result;
+            }
+            catch
+            {
+                client.Abort();
+                throw;
+            }
         }
 
         public static string GetCustShiBieMa(string userId, string password)
         {
             BradeRixServiceReference.BradeRixServiceSoapClient client = new BradeRixServiceReference.BradeRixServiceSoapClient();
-            return client.GetCustShiBieMa(userId, password);
+            try
+            {
+                string result = client.GetCustShiBieMa(userId, password);
+                client.Close();
+                return result;
+            }
+            catch
+            {
+                client.Abort();
+                throw;
+            }
         }
 
         public static string GetCustCaption(string userId, string password)
         {
             BradeRixServiceReference.BradeRixServiceSoapClient client = new BradeRixServiceReference.BradeRixServiceSoapClient();
-            return client.GetCustCaption(userId, password);
+            try
+            {
+                string result = client.GetCustCaption(userId, password);
+                client.Close();
+                return result;
+            }
+            catch
+            {
+                client.Abort();
+                throw;
+            }
         }
     }
 }

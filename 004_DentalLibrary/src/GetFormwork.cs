@@ -377,11 +377,12 @@ namespace DentalLibrary
                                           MemoryStream ms;
                                           ms = new MemoryStream(mphoto, true);
                                           ms.Write(mphoto, 0, mphoto.Length);
+                                          ms.Position = 0;
                                           Image image;
                                           image = new Bitmap(ms);
+                                          g.DrawImage(image, cY, cX, 10, 10);
                                           ms.Close();
                                           ms.Dispose();
-                                          g.DrawImage(image, cY, cX, 10, 10);
                                       }
                                   }
                                   dr_com.Close();

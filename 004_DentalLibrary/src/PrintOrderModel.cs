@@ -8,27 +8,23 @@ namespace DentalLibrary
     public class PrintOrderModel
     {
         #region 成员定义
-        /// <summary>
-        /// Mid, patientAge, and the fields from annex onward are per instance. Most other order
-        /// fields are static and shared by every PrintOrderModel.
-        /// </summary>
         private int Mid;
         /// <summary>
         /// 订单号
         /// </summary>
-        private static string Orderid;
+        private string Orderid;
         /// <summary>
         /// 医院
         /// </summary>
-        private static string hospital;
+        private string hospital;
         /// <summary>
         /// 医生
         /// </summary>
-        private static string doctor;
+        private string doctor;
         /// <summary>
         /// 病人
         /// </summary>
-        private static string patient;
+        private string patient;
         /// <summary>
         /// 年龄
         /// </summary>
@@ -36,73 +32,73 @@ namespace DentalLibrary
         /// <summary>
         /// 产品数组
         /// </summary>
-        private static List<Product> product = new List<Product>();
+        private List<Product> product = new List<Product>();
         /// <summary>
         /// 接单日期
         /// </summary>
-        private static string acceptDate;
+        private string acceptDate;
         /// <summary>
         /// 送货日期
         /// </summary>
-        private static string sendtime;
+        private string sendtime;
         /// <summary>
         /// 备注
         /// </summary>
-        private static string remark;
+        private string remark;
         /// <summary>
         /// 区别
         /// </summary>
-        private static string district;
+        private string district;
 
         /// <summary>
         /// 送货人
         /// </summary>
-        private static string sendman;
+        private string sendman;
         /// <summary>
         /// 盒数
         /// </summary>
-        private static string boxno;
+        private string boxno;
         /// <summary>
         /// 客户编号
         /// </summary>
-        private static string customnum;
+        private string customnum;
         /// <summary>
         /// 打印时间
         /// </summary>
-        private static string printdatetime;
+        private string printdatetime;
         /// <summary>
         /// 操作员
         /// </summary>
-        private static string operators;
+        private string operators;
         /// <summary>
         /// logo图片
         /// </summary>
-        private static byte[] logo;
+        private byte[] logo;
 
         /// <summary>
         /// 统计
         /// </summary>
-        private static string allCount;//统计
+        private string allCount;//统计
         /// <summary>
         /// 齿位
         /// </summary>
-        private static string[] toothPosSum;
+        private string[] toothPosSum;
         /// <summary>
         /// 订单方式
         /// </summary>
-        private static string dxprice;
+        private string dxprice;
         /// <summary>
         /// 计划送货时间
         /// </summary>
-        private static string planDateTime;
+        private string planDateTime;
         /// <summary>
         /// 完成时间
         /// </summary>
-        private static string finishDateTime;
+        private string finishDateTime;
         /// <summary>
         /// 连体信息
         /// </summary>
-        private static string[] bridge;
+        private string[] bridge;
 
 
         private string annex;
@@ -136,36 +132,28 @@ namespace DentalLibrary
             get { return Mid; }
         }
 
-        /// <summary>
-        /// This property reads and writes a static field. Setting OrderId on one instance changes
-        /// it for every instance, so two orders cannot be filled side by side. Build and print one
-        /// order before starting the next.
-        /// </summary>
         public string OrderId
         {
-            set { PrintOrderModel.Orderid = value; }
-            get { return PrintOrderModel.Orderid; }
+            set { this.Orderid = value; }
+            get { return this.Orderid; }
         }
         public string Hospital
         {
-            set { PrintOrderModel.hospital = value; }
-            get { return PrintOrderModel.hospital; }
+            set { this.hospital = value; }
+            get { return this.hospital; }
         }
         public string Doctor
         {
-            set { PrintOrderModel.doctor = value; }
-            get { return PrintOrderModel.doctor; }
+            set { this.doctor = value; }
+            get { return this.doctor; }
         }
 
         public string Patient
         {
-            set { PrintOrderModel.patient = value; }
-            get { return PrintOrderModel.patient; }
+            set { this.patient = value; }
+            get { return this.patient; }
         }
 
-        /// <summary>
-        /// Unlike the neighbouring patient fields, age is stored per instance.
-        /// </summary>
         public string PatientAge
         {
             set { this.patientAge = value; }
@@ -174,112 +162,111 @@ namespace DentalLibrary
 
 
         /// <summary>
-        /// The list is one static instance shared by all models. Adding to Product on a new model
-        /// appends to the previous order's products unless the list is cleared or replaced first.
-        /// Assigning null here makes every later read return null.
+        /// Each model starts with its own empty list. Assigning null here makes every later read
+        /// return null.
         /// </summary>
         public List<Product> Product
         {
-            set { PrintOrderModel.product = value; }
-            get { return PrintOrderModel.product; }
+            set { this.product = value; }
+            get { return this.product; }
         }
 
         public string AcceptDate
         {
-            set { PrintOrderModel.acceptDate = value; }
-            get { return PrintOrderModel.acceptDate; }
+            set { this.acceptDate = value; }
+            get { return this.acceptDate; }
         }
         public string Sendtime
         {
-            set { PrintOrderModel.sendtime = value; }
-            get { return PrintOrderModel.sendtime; }
+            set { this.sendtime = value; }
+            get { return this.sendtime; }
         }
         public string Remark
         {
-            set { PrintOrderModel.remark = value; }
-            get { return PrintOrderModel.remark; }
+            set { this.remark = value; }
+            get { return this.remark; }
         }
 
         public string District
         {
-            set { PrintOrderModel.district = value; }
-            get { return PrintOrderModel.district; }
+            set { this.district = value; }
+            get { return this.district; }
         }
 
         public string Sendman
         {
-            set { PrintOrderModel.sendman = value; }
-            get { return PrintOrderModel.sendman; }
+            set { this.sendman = value; }
+            get { return this.sendman; }
         }
         public string BoxNo
         {
-            set { PrintOrderModel.boxno = value; }
-            get { return PrintOrderModel.boxno; }
+            set { this.boxno = value; }
+            get { return this.boxno; }
         }
         public string CustomNum
         {
-            set { PrintOrderModel.customnum = value; }
-            get { return PrintOrderModel.customnum; }
+            set { this.customnum = value; }
+            get { return this.customnum; }
         }
         public string PrintdateTime
         {
-            set { PrintOrderModel.printdatetime = value; }
-            get { return PrintOrderModel.printdatetime; }
+            set { this.printdatetime = value; }
+            get { return this.printdatetime; }
         }
         public string Operators
         {
-            set { PrintOrderModel.operators = value; }
-            get { return PrintOrderModel.operators; }
+            set { this.operators = value; }
+            get { return this.operators; }
         }
 
         /// <summary>
         /// The array reference is stored, not copied. Changing the caller's bytes afterwards
-        /// changes the logo every model returns.
+        /// changes the logo the model returns.
         /// </summary>
         public byte[] Logo
         {
-            set { PrintOrderModel.logo = value; }
-            get { return PrintOrderModel.logo; }
+            set { this.logo = value; }
+            get { return this.logo; }
         }
 
         public string AllCount
         {
-            set { PrintOrderModel.allCount = value; }
-            get { return PrintOrderModel.allCount; }
+            set { this.allCount = value; }
+            get { return this.allCount; }
         }
 
         /// <summary>
-        /// Like Bridge, this is a static array held by reference and starts as null until assigned.
+        /// Like Bridge, this is an array held by reference and starts as null until assigned.
         /// Readers must handle null.
         /// </summary>
         public string[] ToothPosSum
         {
-            set { PrintOrderModel.toothPosSum = value; }
-            get { return PrintOrderModel.toothPosSum; }
+            set { this.toothPosSum = value; }
+            get { return this.toothPosSum; }
         }
 
         public  string DXprice
         {
-            set { PrintOrderModel.dxprice = value; }
-            get { return PrintOrderModel.dxprice; }
+            set { this.dxprice = value; }
+            get { return this.dxprice; }
         }
 
         public string PlanDateTime
         {
-            set { PrintOrderModel.planDateTime = value; }
-            get { return PrintOrderModel.planDateTime; }
+            set { this.planDateTime = value; }
+            get { return this.planDateTime; }
         }
 
         public string FinishDateTime
         {
-            set { PrintOrderModel.finishDateTime = value; }
-            get { return PrintOrderModel.finishDateTime; }
+            set { this.finishDateTime = value; }
+            get { return this.finishDateTime; }
         }
 
         public string[] Bridge
         {
-            set { PrintOrderModel.bridge = value; }
-            get { return PrintOrderModel.bridge; }
+            set { this.bridge = value; }
+            get { return this.bridge; }
         }
 
         /// <summary>
@@ -306,10 +293,6 @@ namespace DentalLibrary
         }
         #endregion
 
-        /// <summary>
-        /// Creating a model does not reset the static fields. A new instance starts with whatever
-        /// values the last order set.
-        /// </summary>
         public PrintOrderModel()
         {
 

@@ -9,49 +9,45 @@ namespace DentalLibrary
         {
         }
 
-         /// <summary>
-         /// These six fields are static, so every instance shares them and a value set through one
-         /// instance is seen through all of them. OldOrderid and Lastpreson stay per instance.
-         /// </summary>
-         static string nextDept;
-         static string redoKind;
-         static string ename;
-         static string dept;
-          static string redoRemark;
-          static string redoReason;
+         string nextDept;
+         string redoKind;
+         string ename;
+         string dept;
+          string redoRemark;
+          string redoReason;
           string oldOrderid;
           string lastpreson;
 
          public string NextDept
         {
-            get { return PrintRedoModel.nextDept; }
-            set { PrintRedoModel.nextDept = value; }
+            get { return nextDept; }
+            set { nextDept = value; }
         }
     
          public string RedoKind
         {
-            get { return PrintRedoModel.redoKind; }
-            set { PrintRedoModel.redoKind = value; }
+            get { return redoKind; }
+            set { redoKind = value; }
         }
           public string Ename
         {
-            get { return PrintRedoModel.ename; }
-            set { PrintRedoModel.ename = value; }
+            get { return ename; }
+            set { ename = value; }
         }
           public string Dept
         {
-            get { return PrintRedoModel.dept; }
-            set { PrintRedoModel.dept = value; }
+            get { return dept; }
+            set { dept = value; }
         }
           public string RedoRemark
         {
-            get { return PrintRedoModel.redoRemark; }
-            set { PrintRedoModel.redoRemark = value; }
+            get { return redoRemark; }
+            set { redoRemark = value; }
         }
           public string RedoReason
         {
-            get { return PrintRedoModel.redoReason; }
-            set { PrintRedoModel.redoReason = value; }
+            get { return redoReason; }
+            set { redoReason = value; }
         }
           public string OldOrderid
         {

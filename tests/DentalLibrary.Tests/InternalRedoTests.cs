@@ -5,8 +5,8 @@ using DentalLibrary;
 using Xunit;
 using ZXing;
 
-// GetFormwork.OrderDirect with a PrintInternalModel: the internal-redo slip, drawn from the
-// models (not the order tables) on the template's items.
+// GetFormwork.OrderDirect with a PrintInternalModel (the internal-redo slip) or a PrintRedoModel
+// (the rework card), drawn from the models (not the order tables) on the template's items.
 public class InternalRedoTests
 {
     [Fact]
@@ -66,5 +66,39 @@ public class InternalRedoTests
         Assert.True(Page.Same(page, expected, 150, 20, 100, 10), "subtotal");
         // Quadrant 2 reads 1 2 3 whatever order the positions come in, the lost tooth in its place.
         Assert.True(Page.Same(page, card(new[] { "23", "21", "22" }), 50, 70, 200, 40), "chart");
+    }
+
+    [Fact]
+    public void OrdersAndReworksFilledSideBySidePrintTheirOwnValues()
+    {
+        string db = TestDatabase.Create("side_by_side");
+        TestDatabase.Execute(db, "insert into tb_paper (zzname, zsizew, zsizeh) values ('卡>300*400', 400, 300)\n" +
+            "insert into tb_mb (mbname, zzid) values ('外返', 2)\n" +
+            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (3, '宋体', 9, 20, 5, 1)\n" +
+            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (71, '宋体', 9, 40, 5, 1)\n" +
+            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (33, '宋体', 9, 60, 5, 1)");
+        Func<string, string, PrintOrderModel> order = (hospital, product) =>
+        {
+            var o = new PrintOrderModel { Hospital = hospital };
+            o.Product.Add(new Product { ProductName = product, ProNum = "1", ProSPrice = "100", Material = "" });
+            return o;
+        };
+        // The second order and rework are filled before the first is printed.
+        var first = order("甲医院", "全冠");
+        var firstRedo = new PrintRedoModel { RedoKind = "重做" };
+        var second = order("乙医院", "贴面");
+        var secondRedo = new PrintRedoModel { RedoKind = "返修" };
+        Func<PrintOrderModel, PrintRedoModel, Bitmap> card = (o, r) =>
+            Page.Draw(g => new GetFormwork().OrderDirect(new GetMBModel { Mbid = 1, gpi = g }, o, r), 400, 300);
+        foreach (var c in new[] { (card(first, firstRedo), new[] { "甲医院", "重做", "全冠" }), (card(second, secondRedo), new[] { "乙医院", "返修", "贴面" }) })
+        {
+            // 医院名称, 外返类别 and the one product's name, 20 mm apart; nothing more below them.
+            var expected = Page.Draw(g =>
+            {
+                var f = new Font("宋体", 9);
+                for (int i = 0; i < 3; i++) g.DrawString(c.Item2[i], f, Brushes.Black, 5, 20 + 20 * i);
+            }, 400, 300);
+            Assert.True(Page.Same(c.Item1, expected, 5, 20, 100, 60), c.Item2[0]);
+        }
     }
 }

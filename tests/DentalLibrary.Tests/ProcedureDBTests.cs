@@ -33,6 +33,28 @@ public class ProcedureDBTests : HomeTables
     }
 
     [Fact]
+    public void ProductsWithoutDepartmentOrEmployeeStepsDoNotEndTheCheck()
+    {
+        var opd = new OrderProcedureDetail();
+        // A product with no step in the department, then one with open steps for both.
+        opd.setProductProcedureDetailArr(new ArrayList { Product("", "", "", ""), Product("上瓷/修形", "", "上瓷", "") });
+        Assert.Empty(opd.cannotInsertReasons());
+        // A finished product with no step of the employee's, then one the department has still open.
+        opd.setProductProcedureDetailArr(new ArrayList { Product("上瓷", "上瓷", "", ""), Product("上瓷/修形", "上瓷", "修形", "") });
+        Assert.Empty(opd.cannotInsertReasons());
+    }
+
+    static ProductProcedureDetail Product(string dept, string deptDone, string employee, string employeeDone)
+    {
+        var p = new ProductProcedureDetail();
+        p.setDepartmentProcedureName(dept);
+        p.setDepartmentFinished(deptDone);
+        p.setEmployeeProcedureName(employee);
+        p.setEmployeeFinished(employeeDone);
+        return p;
+    }
+
+    [Fact]
     public void StepsByOrderIdAndProductName()
     {
         Hashtable byOrder = new ProcedureDB(Conn).selectOrdersProcedureInfoHashtable("小王", "瓷粉部", "1, 3");

@@ -38,6 +38,8 @@ public class ToothPositionTests
         // An order naming only the lower jaw still shows its lost teeth (31, lower right).
         var jaw = tp.getToothPositionBmp("6x", "31");
         Assert.True(Pixels.Any(jaw, 76, 120, 16, 29, Pixels.Red));
+        // So does an order with no teeth listed at all.
+        Assert.True(Pixels.Any(tp.getToothPositionBmp("", "31"), 76, 120, 16, 29, Pixels.Red));
     }
 
     [Fact]

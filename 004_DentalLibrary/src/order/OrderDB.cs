@@ -1306,7 +1306,7 @@ namespace DentalLibrary.order
             OrderDetail od1 = new OrderDetail();
                         od1.setOrderId(orderId.ToString());
                         od1.setProductsCount(productsCountArr);
-                        orderProductsCountArr.Add(od1);
+                        if (rd.HasRows) orderProductsCountArr.Add(od1);
             }
             catch (Exception ex)
             {
@@ -1424,7 +1424,7 @@ namespace DentalLibrary.order
                         osDetail.setArea(oarea);
                         osDetail.setProductsCount(productsCountArr);
                         osDetail.setProductsPrice(productsPriceArr);
-                        data.Add(osDetail);
+                        if (rd.HasRows) data.Add(osDetail);
             }
             catch (Exception ex)
             {
@@ -1547,7 +1547,7 @@ namespace DentalLibrary.order
                                 osDetail.setArea(oarea);
                                 osDetail.setProductsCount(productsCountArr);
                                 osDetail.setProductsPrice(productsPriceArr);
-                                data.Add(osDetail);
+                                if (rd.HasRows) data.Add(osDetail);
                         
 
             }
@@ -1677,7 +1677,7 @@ namespace DentalLibrary.order
                         osDetail.setArea(oarea);
                         osDetail.setProductsCount(productsCountArr);
                         osDetail.setProductsPrice(productsPriceArr);
-                        data.Add(osDetail);
+                        if (rd.HasRows) data.Add(osDetail);
             }
             catch (Exception ex)
             {

@@ -31,6 +31,7 @@ namespace DentalLibrary.print
             // the 180-pixel bitmap.
             drawToothPosition(teethPositionStr,0,0,1,g);
            
+            g.Dispose();
             return img;
         }
 
@@ -46,6 +47,7 @@ namespace DentalLibrary.print
 
             drawToothPosition(teethPositionStr, lostTeethPositionStr, 0, 0, 1, g);
 
+            g.Dispose();
             return img;
         }
 
@@ -61,6 +63,7 @@ namespace DentalLibrary.print
 
             drawToothPosition(teethPositionStr, lostTeethPositionStr, Bridege, 0, 0, 1, g);
 
+            g.Dispose();
             return img;
         }
 
@@ -158,6 +161,7 @@ namespace DentalLibrary.print
             {
                 g.DrawString(xiah, drawFont, Brushes.Black, new RectangleF(X + W, Y + H / 2, fontsize*4, H / 2), drawFormat2);
             }
+            bp.Dispose(); drawFont.Dispose(); drawFormat.Dispose(); drawFormat2.Dispose();
 
 
         }
@@ -226,13 +230,13 @@ namespace DentalLibrary.print
 
             teethPositionStr = string.Join("/",teethPs);
             // When the tooth list holds no real teeth, the lost teeth are drawn on their own.
-            // "11/21" becomes "111/211/" and is placed in front of the rest. With an empty tooth
-            // list the string ends in '/', and the empty last piece fails in Substring.
+            // "11/21" becomes "111/211/" and is placed in front of the rest. The '/' left at the
+            // end by an empty tooth list is cut off.
             if (flag && lostTeethPositionStr != "")
             {
                 string teethP = lostTeethPositionStr + "/";
                 teethP = teethP.Replace("/", "1/");
-                teethPositionStr = teethP + teethPositionStr;
+                teethPositionStr = (teethP + teethPositionStr).TrimEnd('/');
             }
             
             Pen bp = new Pen(Color.Black);
@@ -382,6 +386,7 @@ namespace DentalLibrary.print
             {
                 g.DrawString(xiah, drawFont, Brushes.Black, new RectangleF(X + W, Y + H / 2, fontsize*4, H / 2), drawFormat);
             }
+            bp.Dispose(); drawFont.Dispose(); drawFormat.Dispose(); pdrawFormat.Dispose(); drawFormat2.Dispose();
 
             
         }
@@ -823,6 +828,7 @@ namespace DentalLibrary.print
             {
                 g.DrawString(xiah, drawFont, Brushes.Black, new RectangleF(X + W, Y + H / 2, fontsize * 4, H / 2), drawFormat);
             }
+            bp.Dispose(); drawFont.Dispose(); drawFormat.Dispose(); pdrawFormat.Dispose(); drawFormat2.Dispose();
 
            
         }

@@ -66,11 +66,11 @@ namespace DentalLibrary.process
                 for (int i = 0; i < productProcedureDetailArr.Count; i++) 
                 {
                     productProcedureDetail = (ProductProcedureDetail)productProcedureDetailArr[i];
-                    // The scan stops at the first product with no department procedure name, and
-                    // later products are not examined.
+                    // A product with no department procedure name is skipped, and the scan goes on
+                    // with the next product.
                     if (productProcedureDetail.getDepartmentProcedureName() == "") 
                     {
-                        break;
+                        continue;
                     }
                     departmentProcedure = true;
                     // Only the lengths of the finished and procedure name strings are compared.
@@ -81,8 +81,7 @@ namespace DentalLibrary.process
                     }
                     if (productProcedureDetail.getEmployeeProcedureName() == "")
                     {
-                        // Stopping here also skips the department check for every later product.
-                        break;
+                        continue;
                     }
                     employeeProcedure = true;
                     if(productProcedureDetail.getEmployeeFinished().Length!=productProcedureDetail.getEmployeeProcedureName().Length)

@@ -421,11 +421,10 @@ namespace DentalLibrary
                         // category.
                         int proSumNum = products.Count;//总的小分类数
                         // When the template sets no per-page limit, all categories go on one page.
-                        // If the order also has no categories, proNum stays 0 and the modulo below
-                        // throws, which the outer catch reports.
+                        // An order with no categories then prints no card, as under a limit.
                         if (proNum == 0)
                         {
-                            proNum = products.Count;
+                            proNum = Math.Max(products.Count, 1);
                         }
                         int mbnum = 0; //没有小分类的模版只打印一个
                         if (proSumNum % proNum != 0)
@@ -1109,13 +1108,15 @@ namespace DentalLibrary
                                         {
                                             MemoryStream Stream = new MemoryStream(by, true);
                                             // The stream is writable and is written over itself
-                                            // with the same bytes, so the content is unchanged
-                                            // before the bitmap reads it.
+                                            // with the same bytes, so the content is unchanged;
+                                            // it is rewound for the bitmap and kept open until
+                                            // the image is drawn.
                                             Stream.Write(by, 0, by.Length);
+                                            Stream.Position = 0;
                                             Image newImage = new Bitmap(Stream);
+                                            g.DrawImage(newImage, L, P, 10, 10);
                                             Stream.Close();
                                             Stream.Dispose();
-                                            g.DrawImage(newImage, L, P, 10, 10);
                                         }
                                     }
                                     CapReader.Close();
@@ -2676,6 +2677,10 @@ namespace DentalLibrary
                 {
                     return sqlearn;
                 }
+                //查询结束释放资源
+                Dtreader.Close();
+                Dtreader.Dispose();
+                classsql.con_close();
 
                 sqlearn = "select distinct Material  from Mechanic  order by Material ";
                 dtput = classsql.getDt(sqlearn);
@@ -2712,10 +2717,6 @@ namespace DentalLibrary
                         sqlearn = "0001";
                     }
                 }
-                //查询结束释放资源
-                Dtreader.Close();
-                Dtreader.Dispose();
-                classsql.con_close();
             }
             catch (Exception e)
             {

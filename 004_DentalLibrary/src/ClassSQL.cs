@@ -107,6 +107,7 @@ namespace DentalLibrary
             SqlDataAdapter msda = new SqlDataAdapter(sqlstr, MY_con);
             DataTable dt = new DataTable();
             msda.Fill(dt);
+            con_close();
             return dt;
         }
 
@@ -176,6 +177,8 @@ namespace DentalLibrary
             DataTable dt ;
             SqlCommand cmd = new SqlCommand();
             List<string> kinds = SplitToothKinds(strToothKind);
+            if (kinds.Count == 0)
+                return str;
             string inList = "";
             for (i = 0; i < kinds.Count; i++)
             {
@@ -193,6 +196,7 @@ namespace DentalLibrary
             SqlDataAdapter msda = new SqlDataAdapter(cmd);
             dt = new DataTable();
             msda.Fill(dt);
+            con_close();
             for (i = 0; i < dt.Rows.Count; i++)
             {
                 // When the kind changes from the previous row, a position is added only if its
@@ -295,6 +299,8 @@ namespace DentalLibrary
                     }
                 }
             }
+            read.Close();
+            con_close();
         }
         /// <summary>
         /// The command runs once through ExecuteNonQuery and again through Fill. The static ds must
@@ -304,7 +310,7 @@ namespace DentalLibrary
         {
             getcon();
 
-            SqlCommand com = new SqlCommand(strcmd, getcon());
+            SqlCommand com = new SqlCommand(strcmd, MY_con);
 
             com.ExecuteNonQuery();
 

@@ -14,7 +14,7 @@ namespace DentalLibrary
         {
             return conString;
         }
-        private string conString = "SERVER=localhost;uid=sa;pwd=;database=drarolio";
+        private string conString = "";
 
         private SqlConnection con; //数据连接
         private SqlCommand cmd; //操作命令

@@ -230,6 +230,20 @@ update tb_mb set howmanytoothkind = 1
     }
 
     [Fact]
+    public void OrderWithoutCategoriesLeavesTheNextOrderPrinting()
+    {
+        string db = TestDatabase.Create("card_nocategory");
+        // Order 2 has no products; the template sets no per-page limit.
+        TestDatabase.Execute(db, Order + "\ninsert into mechanic (FactureNo, HName, InputDate) values ('F2', '和平医院', '2024-05-06')\n" + Item(1, 2, 20, 20));
+        var c = Engine(1, "2", "1");
+        Page.Card(c, out bool more, 400, 300);
+        Assert.True(more);
+        var card = Page.Card(c, out more, 400, 300);
+        Assert.False(more);
+        Assert.True(Page.Same(card, Page.Draw(g => g.DrawString("F24050601", new Font("宋体", 9), Brushes.Black, 20, 20), 400, 300), 15, 15, 100, 25));
+    }
+
+    [Fact]
     public void UnitPriceUsesTheClinicPriceListOnlyWhereTheClinicHasOne()
     {
         string db = TestDatabase.Create("card_price");

@@ -42,4 +42,21 @@ public class ClassSQLTests
             Assert.Equal(3, reader.GetInt32(0));
         }
     }
+
+    // Each helper closes the connection it opened; GetSumPos with no products finds no positions.
+    [Fact]
+    public void HelpersCloseTheirConnection()
+    {
+        TestDatabase.Create("classsql_close");
+        ClassSQL sql = new ClassSQL();
+        Assert.Equal(1, sql.getDt("select * from tb_paper").Rows.Count);
+        Assert.Equal(ConnectionState.Closed, ClassSQL.MY_con.State);
+        Assert.Equal("0", sql.GetFirst("select zsizew from tb_paper where zsizew=1", 1));
+        Assert.Equal(ConnectionState.Closed, ClassSQL.MY_con.State);
+        Assert.Equal("", sql.GetSumPos(7, "'全冠'"));
+        Assert.Equal(ConnectionState.Closed, ClassSQL.MY_con.State);
+        Assert.Equal("", sql.GetSumPos(7, " "));
+        sql.cmbAdd(new ComboBox(), "tb_paper", 2);
+        Assert.Equal(ConnectionState.Closed, ClassSQL.MY_con.State);
+    }
 }

@@ -62,6 +62,17 @@ public class RightButtonMenuTests : HomeTables
     }
 
     [Fact]
+    public void FinanceMonthWorksAgainAfterAFailedCall()
+    {
+        var menu = new RightButtonMenu(Conn);
+        TestDatabase.Execute(Db, "update mechanic set countdate = '2024-03-15' where id = 1");
+        Assert.False(menu.setFinanceOnLastOrNextMonth(new ArrayList(), 1));
+        Assert.True(menu.setFinanceOnLastOrNextMonth(new ArrayList { 1 }, 1));
+        Assert.Equal(new DateTime(2024, 4, 15), Scalar("select countdate from mechanic where id = 1"));
+        Assert.Single(Boxes.Messages);
+    }
+
+    [Fact]
     public void DeleteRemovesOrdersWithTheirDetails()
     {
         Assert.Equal("'1', 'o''k'", RightButtonMenu.arrToSqlString(new ArrayList { 1, "o'k" }));

@@ -304,15 +304,20 @@ namespace DentalLibrary.current
             if (con.State == ConnectionState.Closed) con.Open();//增加判断是否打开
             SqlDataAdapter da = new SqlDataAdapter(sqlstr, con);
             DataSet ds = new DataSet();
-            da.Fill(ds);
+            try
+            {
+                da.Fill(ds);
+            }
+            finally
+            {
+                if (con.State == ConnectionState.Open)
+                {
+                    con.Close();
+                }
+            }
             // Only the first result table is returned; Tables[0] throws when the query produces no
             // result set.
             DataTable dt = ds.Tables[0];
-            // There is no try/finally here, so if Fill throws, the connection stays open.
-            if (con.State == ConnectionState.Open)
-            {
-                con.Close();
-            }
             return dt;
         }
 

@@ -201,6 +201,7 @@ namespace DentalLibrary.current
                 con.Open();
                 string strSql = "UPDATE e1 SET e1.countdate = DATEADD(MM, @financeState, ISNULL(e2.countdate, GETDATE())) FROM mechanic e1 LEFT JOIN mechanic e2 ON e2.id = e1.id WHERE e1.id IN (" + arrToSqlString(orderIdArr) + ") ";
                 cmd.CommandText = strSql;
+                cmd.Parameters.Clear();
                 cmd.Parameters.Add("@financeState", SqlDbType.Int, 4);
                 cmd.Parameters["@financeState"].Value = val;
                 cmd.Connection = con;
@@ -316,7 +317,7 @@ namespace DentalLibrary.current
             try
             {
                 con.Open();
-                string strSql = "DELETE dd FROM mechanic e, mdetail d, mddetail dd WHERE d.mid = e.id AND (dd.mdid = d.id OR dd.mid = e.id) AND e.id IN (" + arrToSqlString(orderIdArr) + ");" +
+                string strSql = "DELETE dd FROM mechanic e LEFT JOIN mdetail d ON d.mid = e.id, mddetail dd WHERE (dd.mdid = d.id OR dd.mid = e.id) AND e.id IN (" + arrToSqlString(orderIdArr) + ");" +
                                 "DELETE d FROM mechanic e, mdetail d WHERE d.mid = e.id AND e.id IN (" + arrToSqlString(orderIdArr) + ");" +
                                 "DELETE FROM mechanic WHERE id IN (" + arrToSqlString(orderIdArr) + ");";
                 cmd.CommandText = strSql;

@@ -24,6 +24,7 @@ namespace DentalLibrary.print
             g.Clear(Color.White);
 
             drawOrderState(finishState, sendState, g);
+            g.Dispose();
             return tmpBitmap;
         }
 
@@ -41,10 +42,9 @@ namespace DentalLibrary.print
             // which fits the 20 pixel circle.
             Font font = new Font("宋体", height, FontStyle.Bold);
             StringFormat sf = new StringFormat();
-            // Far alignment on both axes places the character at the bottom right of its 20 by 20
-            // box.
-            sf.Alignment = StringAlignment.Far;
-            sf.LineAlignment = System.Drawing.StringAlignment.Far;
+            // Centre alignment on both axes places the character in the middle of its 20 by 20 box.
+            sf.Alignment = StringAlignment.Center;
+            sf.LineAlignment = System.Drawing.StringAlignment.Center;
 
             if (finishState == 1 || finishState == 5)
             {
@@ -58,6 +58,9 @@ namespace DentalLibrary.print
                 g.FillEllipse(Brushes.OrangeRed, 35, 5, 20, 20);
                 g.DrawString("发", font, Brushes.Black, new RectangleF(35, 5, 20, 20), sf);
             }
+            p.Dispose();
+            font.Dispose();
+            sf.Dispose();
 
         }
 

@@ -96,6 +96,7 @@ Public Class frmQHUpdate
             pBar.Visible = True : pBar.Value = 0
             pBar.Minimum = 0 : pBar.Maximum = dgvContent.Rows.Count - 1
             i = 0
+            txtMsg.Text = ""
             If strSoftKind = "1" Then
                 ' The last grid row is the blank new row, so the loop stops one before it. Each
                 ' Set*Date call moves i past all rows of its order and leaves it on the last of
@@ -122,10 +123,11 @@ Public Class frmQHUpdate
                 Next
             End If
             pBar.Visible = False
-            ' Set*Date catch their own errors, so the loop gets here even when some orders were
-            ' not accepted. Those orders stay unrecorded and show again under "not uploaded".
+            ' Set*Date catch their own errors and show them, so the loop gets here even when some
+            ' orders were not accepted; success is shown only when none failed. Those orders stay
+            ' unrecorded and show again under "not uploaded".
             intMCount = 0
-            txtMsg.Text = "上传成功。"
+            If txtMsg.Text = "" Then txtMsg.Text = "上传成功。"
         Catch ex As Exception
             pBar.Visible = False
             txtMsg.Text = ex.Message
@@ -264,10 +266,10 @@ Public Class frmQHUpdate
 
         dgvContent.DataSource = dt
 
-        ' A separate count of orders, not detail rows, in the range with uploadable products. It
-        ' is used as the count for this layout.
+        ' A separate count of orders, not detail rows, in the range and upload state with
+        ' uploadable products. It is used as the count for this layout.
         strWhere = "select count(0) from mechanic where  HName in (" + strHname + ") and AcceptDate>='" + sDate + "' and Acceptdate<='" + eDate + "'  " + _
-                " and id in (select mid from mdetail,product,braderixProSet where  toothkind=name and Product.id=braderixProSet.ProductID )"
+                " and id in (select mid from mdetail,product,braderixProSet where  toothkind=name and Product.id=braderixProSet.ProductID ) and id " + IIf(radUnLoad.Checked, "not ", "") + "in (select mid from lanteNiaID)"
         dt = GetDataResult(strWhere)
         If dt.Rows.Count > 0 Then
             intMCount = dt.Rows(0).Item(0)
@@ -283,9 +285,9 @@ Public Class frmQHUpdate
         Dim dt As DataTable
 
 
-        ' At most 100 detail rows are returned. Tooth positions are the four quadrant fields,
-        ' trimmed and joined with "|".
-        strWhere = "select top 100 isnull(UserCoder,'')+orders.order_id '卡号',hospital '医院',doctor '医生',patient '病人',sex '性别',age '年龄',indate '收模时间',preoutdate '完成时间',isnull(require,'') '备注','' '牙色',itemname '义齿产品',cast(qty as int) '数量',braderixMeterialID '材料',rtrim(ltrim(a_teeth))+'|'+rtrim(ltrim(b_teeth))+'|'+rtrim(ltrim(c_teeth))+'|'+rtrim(ltrim(d_teeth)) '牙位',orders.order_id ' ' "
+        ' 100 detail rows are returned, and with ties the rest of the last order's rows, so no order
+        ' is cut. Tooth positions are the four quadrant fields, trimmed and joined with "|".
+        strWhere = "select top 100 with ties isnull(UserCoder,'')+orders.order_id '卡号',hospital '医院',doctor '医生',patient '病人',sex '性别',age '年龄',indate '收模时间',preoutdate '完成时间',isnull(require,'') '备注','' '牙色',itemname '义齿产品',cast(qty as int) '数量',braderixMeterialID '材料',rtrim(ltrim(a_teeth))+'|'+rtrim(ltrim(b_teeth))+'|'+rtrim(ltrim(c_teeth))+'|'+rtrim(ltrim(d_teeth)) '牙位',orders.order_id ' ' "
         strWhere += " from orders,ordersdetail,braderixProduct,braderixProSet,products "
         strWhere += " left join braderixUser  on 0=0 "
         strWhere += " where orders.order_ID=ordersdetail.order_id and ordersdetail.productid=products.id and products.itemname=braderixProduct.Name and braderixProduct.id=braderixProSet.ProductID "
@@ -441,27 +443,30 @@ Public Class frmQHUpdate
         intmbcode = GetDataResult("select mbid from tb_mb where MBName='" + Replace(cboCard.Text, "'", "''") + "'").Rows(0).Item(0)
         If intmbcode = 0 Then
             txtMsg.Text = "未指定打印格式，请在本机设置中进行指定！"
+            ' No card can be drawn, so the row moves past the last card and printing ends.
+            intPrintRow = dgvContent.RowCount - 1
             Exit Sub
         End If
         gmi.Mbid = intmbcode
         gmi.gpi = g
         pom.OrderId = strBillCode
         pom.Hospital = dgvContent.Rows(intPrintRow).Cells(1).Value
-        pom.Doctor = dgvContent.Rows(intPrintRow).Cells(2).Value
-        pom.Patient = dgvContent.Rows(intPrintRow).Cells(3).Value
-        pom.PatientAge = dgvContent.Rows(intPrintRow).Cells(5).Value
+        ' & "" turns a null cell into "".
+        pom.Doctor = dgvContent.Rows(intPrintRow).Cells(2).Value & ""
+        pom.Patient = dgvContent.Rows(intPrintRow).Cells(3).Value & ""
+        pom.PatientAge = dgvContent.Rows(intPrintRow).Cells(5).Value & ""
         pom.AcceptDate = dgvContent.Rows(intPrintRow).Cells(6).Value
-        pom.FinishDateTime = dgvContent.Rows(intPrintRow).Cells(7).Value
+        pom.FinishDateTime = dgvContent.Rows(intPrintRow).Cells(7).Value & ""
         ' Finish, planned and send times all come from the finish time column.
-        pom.PlanDateTime = dgvContent.Rows(intPrintRow).Cells(7).Value
-        pom.Sendtime = dgvContent.Rows(intPrintRow).Cells(7).Value
-        pom.Remark = dgvContent.Rows(intPrintRow).Cells(8).Value
+        pom.PlanDateTime = dgvContent.Rows(intPrintRow).Cells(7).Value & ""
+        pom.Sendtime = dgvContent.Rows(intPrintRow).Cells(7).Value & ""
+        pom.Remark = dgvContent.Rows(intPrintRow).Cells(8).Value & ""
 
         ' Header fields come from the first row; each row with the same card number adds one
         ' product.
         While strBillCode = dgvContent.Rows(intPrintRow).Cells(0).Value
             ps = New Product
-            ps.Pcolor = dgvContent.Rows(intPrintRow).Cells(9).Value
+            ps.Pcolor = dgvContent.Rows(intPrintRow).Cells(9).Value & ""
             ps.ProductName = dgvContent.Rows(intPrintRow).Cells(10).Value
             ps.ProNum = dgvContent.Rows(intPrintRow).Cells(11).Value
             ps.ProSPrice = 0

@@ -63,7 +63,7 @@ Public Class frmLoginDB
         Catch ex As Exception
             Return False
         Finally
-
+            sqll.Close()
         End Try
         Return True
     End Function

@@ -206,11 +206,11 @@ Public Class frmMPSet
             ' A product already linked to any material is skipped, so each product has at most one
             ' material. The Tag is placed unquoted, so it must be numeric.
             If GetDataResult("select ID from braderixProSet where ProductID=" & tvProduct.SelectedNode.Tag).Rows.Count > 0 Then Exit Sub
-            lvSelectPro.Items.Add(tvProduct.SelectedNode.Text)
 
             ' A material must be chosen first. When txtSelected is empty, IndexOf returns -1 and
             ' the lookup throws, which the Catch shows.
             SqlCommandExecute("insert into braderixProSet (braderixMeterialID,ProductID) values('" & listMNum(listMName.IndexOf(txtSelected.Text)) & "'," & tvProduct.SelectedNode.Tag & ")")
+            lvSelectPro.Items.Add(tvProduct.SelectedNode.Text)
 
         Catch ex As Exception
             MsgBox(ex.Message)

@@ -12,8 +12,8 @@ Module modFunction
     Public Const MaterialTableName As String = "Material"
 
     Public xmlInfo As XmlDocument = New XmlDocument
-    Public strUserName As String = "heng9admin"
-    Public strPassWord As String = "123456"
+    Public strUserName As String = ""
+    Public strPassWord As String = ""
     ''' <summary>
     ''' Overwritten from node 7 of regedit.xml every time DataBase_ConnectionString runs, so any
     ''' value set here lasts only until the first database call.
@@ -45,12 +45,15 @@ Module modFunction
         Dim cb As New SqlCommandBuilder(da)
         cmd.CommandType = CommandType.Text
         da.SelectCommand = cmd
-        If Kind = 0 Then
-            da.Update(dt)
-        Else
-            da.Fill(dt)
-        End If
-        conn.Close()
+        Try
+            If Kind = 0 Then
+                da.Update(dt)
+            Else
+                da.Fill(dt)
+            End If
+        Finally
+            conn.Close()
+        End Try
         UpdateTable = True
     End Function
 
@@ -70,8 +73,11 @@ Module modFunction
         Dim cmd As New SqlCommand(SqlString, conn)
         cmd.CommandType = CommandType.Text
         da.SelectCommand = cmd
-        da.Fill(dt)
-        conn.Close()
+        Try
+            da.Fill(dt)
+        Finally
+            conn.Close()
+        End Try
         Return dt
     End Function
 
@@ -96,8 +102,11 @@ Module modFunction
             Dim cmd As New SqlCommand(SqlString, conn)
             cmd.CommandType = CommandType.Text
             da.SelectCommand = cmd
-            da.Fill(dt)
-            conn.Close()
+            Try
+                da.Fill(dt)
+            Finally
+                conn.Close()
+            End Try
             Return dt
         Catch ex As Exception
             Dim frm As New frmLoginDB
@@ -147,8 +156,11 @@ Module modFunction
         ' ExecuteNonQuery gives rows affected for INSERT, UPDATE and DELETE and -1 for other
         ' statements. An UPDATE matching no rows returns False, while CREATE TABLE (-1) returns
         ' True.
-        result = cmd.ExecuteNonQuery
-        conn.Close()
+        Try
+            result = cmd.ExecuteNonQuery
+        Finally
+            conn.Close()
+        End Try
         If result = 0 Then
             SqlCommandExecute = False
         Else

@@ -136,6 +136,7 @@ namespace SqlStandIn
                 else throw new SqlError(141, "A SELECT statement that assigns a value to a variable must not be combined with data-retrieval operations.");
             }
             sb.Append(string.Join(", ", items));
+            int tailStart = sb.Length;
             if (from != null) sb.Append(" FROM ").Append(from);
             if (qs.WhereClause != null) sb.Append(" WHERE ").Append(Bool(qs.WhereClause.SearchCondition, sc));
             if (qs.GroupByClause != null)
@@ -150,6 +151,10 @@ namespace SqlStandIn
                 sb.Append(" GROUP BY ").Append(string.Join(", ", g));
             }
             if (qs.HavingClause != null) sb.Append(" HAVING ").Append(Bool(qs.HavingClause.SearchCondition, sc));
+            // FROM to HAVING, and the ORDER BY with a named or numbered column given as its
+            // expression: TOP n WITH TIES counts the rows whose rank is at most n.
+            string tail = sb.ToString(tailStart, sb.Length - tailStart);
+            var ranks = new List<string>();
             sc.Outs = cols;
             if (qs.OrderByClause != null)
             {
@@ -157,19 +162,25 @@ namespace SqlStandIn
                 foreach (var o in qs.OrderByClause.OrderByElements)
                 {
                     string term = null;
+                    int i = -1;
                     var cr = o.Expression as ColumnReferenceExpression;
                     if (cr != null && cr.MultiPartIdentifier != null && cr.MultiPartIdentifier.Identifiers.Count == 1)
                     {
                         var n = cr.MultiPartIdentifier.Identifiers[0].Value;
-                        int i = cols.FindIndex(c => string.Equals(c.Name, n, StringComparison.OrdinalIgnoreCase));
+                        i = cols.FindIndex(c => string.Equals(c.Name, n, StringComparison.OrdinalIgnoreCase));
                         if (i >= 0 && qs.SelectElements[Math.Min(i, qs.SelectElements.Count - 1)] is SelectScalarExpression && ((SelectScalarExpression)qs.SelectElements[i]).ColumnName != null && !aliasAll)
                             term = Q(cols[i].Name);
                         else if (i >= 0 && qs.UniqueRowFilter == UniqueRowFilter.Distinct) term = (i + 1).ToString();
                     }
-                    TType ot = TType.Unknown;
-                    if (term == null) term = Expr(o.Expression, sc, out ot);
+                    TType ot = TType.Unknown, rt = TType.Unknown;
+                    string rank = term;
+                    if (term != null && qs.TopRowFilter != null && qs.TopRowFilter.WithTies)
+                        rank = Expr(((SelectScalarExpression)qs.SelectElements[i]).Expression, sc, out rt);
+                    if (term == null) rank = term = Expr(o.Expression, sc, out ot);
                     if (ot.IsStr) term += " COLLATE TSQL";
+                    if (ot.IsStr || rt.IsStr) rank += " COLLATE TSQL";
                     parts.Add(term + (o.SortOrder == SortOrder.Descending ? " DESC" : ""));
+                    ranks.Add(rank + (o.SortOrder == SortOrder.Descending ? " DESC" : ""));
                 }
                 sb.Append(" ORDER BY ").Append(string.Join(", ", parts));
             }
@@ -179,6 +190,8 @@ namespace SqlStandIn
                 string n = Expr(qs.TopRowFilter.Expression, sc, out t);
                 if (qs.TopRowFilter.Percent)
                     n = "(SELECT CAST((count(*) * (" + n + ") + 99) / 100 AS INTEGER) FROM " + (from ?? "(SELECT 1)") + (qs.WhereClause != null ? " WHERE " + Bool(qs.WhereClause.SearchCondition, sc) : "") + ")";
+                if (qs.TopRowFilter.WithTies && ranks.Count > 0)
+                    n = "(SELECT count(*) FROM (SELECT RANK() OVER (ORDER BY " + string.Join(", ", ranks) + ") AS r" + tail + ") WHERE r <= " + n + ")";
                 sb.Append(" LIMIT ").Append(n);
             }
             return sb.ToString();

@@ -43,6 +43,9 @@ Public Class CardTests
         CreateDatabase("cards")
         OrdersTests.HomeOrders()
         CardTemplate()
+        ' The first card has no doctor, patient, remark, finish time or colour.
+        SqlCommandExecute("update mechanic set DName = null, PName = null, Remark = null, FinishDate = null where FactureNo = 'A1'")
+        SqlCommandExecute("update mdetail set color = null where MID = 1")
         Using closer As New DialogCloser, main As frmQHUpdate = OrdersTests.OpenMain()
             OrdersTests.Search(main, False)
             Raise(main, "cmdPrintCard_Click")
@@ -80,6 +83,28 @@ Public Class CardTests
             Raise(main, "cmdPrintCard_Click")
             Assert.Equal({"LL01J1"}, Pages(main).Select(Function(c) Barcode(c).Text))
             Assert.Equal({"PrintPreviewDialog1"}, closer.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TemplateWithoutIdEndsThePrint()
+        StartService()
+        CreateDatabase("card0")
+        OrdersTests.HomeOrders()
+        SqlCommandExecute("set identity_insert tb_mb on")
+        SqlCommandExecute("insert into tb_mb (mbid, mbname, mblx) values (0, '订单卡', 1)")
+        Using closer As New DialogCloser, main As frmQHUpdate = OrdersTests.OpenMain()
+            OrdersTests.Search(main, False)
+            ' Stops a preview that keeps asking for pages.
+            Dim pages As Integer = 0
+            AddHandler main.Pdoc.PrintPage, Sub(sender As Object, e As PrintPageEventArgs)
+                                                pages += 1
+                                                If pages = 20 Then e.HasMorePages = False
+                                            End Sub
+            Raise(main, "cmdPrintCard_Click")
+            Assert.Equal(1, pages)
+            Assert.Equal("未指定打印格式，请在本机设置中进行指定！", main.txtMsg.Text)
+            Assert.Equal({"未指定打印格式，请在本机设置中进行指定！", "PrintPreviewDialog1"}, closer.Messages)
         End Using
     End Sub
 

@@ -86,6 +86,13 @@ Public Class OrdersTests
             Assert.Empty(main.cblHospital.Items)
             Assert.Equal(3, Search(main, True).Count)
             Assert.Equal({"北门诊所", "城东诊所"}, Clinics(main))
+
+            ' A new order beside the uploaded ones needs an allowance of one.
+            SqlCommandExecute("insert into mechanic (FactureNo, HName, AcceptDate, InputDate) values ('A4', '城东诊所', " & Day(FirstDay, "09:00:00") & ", " & Day(FirstDay, "09:00:00") & ")")
+            SqlCommandExecute("insert into mdetail (MID, ToothKind, TPosition) values (4, '烤瓷牙', '13')")
+            Assert.Equal({"LL01A4|烤瓷牙|13|4"}, Search(main, False))
+            Upload(main, 1)
+            Assert.Equal("上传成功。", main.txtMsg.Text)
             Assert.Empty(closer.Messages)
         End Using
     End Sub
@@ -122,6 +129,26 @@ Public Class OrdersTests
         Using closer As New DialogCloser, main As frmQHUpdate = OpenMain()
             SearchAndUpload(main, "LL01J1|烤瓷牙|12||3||J1", "J1")
             Assert.Equal("12||3|", BradeRixWebClient.GetOrder("heng9admin", "123456", "LL01J1").Tables("OrderDet").Rows(0)("Positions"))
+            Assert.Empty(closer.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SecondLayoutRowCapKeepsTheLastOrderWhole()
+        StartService()
+        CreateDatabase("layout1cap", "1")
+        JxOrders()
+        ' 99 rows of order J0 and two of J1: the cap of 100 rows falls inside J1.
+        SqlCommandExecute("insert into orders values ('J0', '南山诊所', '赵医生', '吴十', '男', 40, " & Day(FirstDay, "00:00:00") & ", " & Day(LastDay, "00:00:00") & ", null)")
+        For i As Integer = 1 To 99
+            SqlCommandExecute("insert into ordersdetail values ('J0', 1, 1, '1', '', '', '')")
+        Next
+        SqlCommandExecute("insert into ordersdetail values ('J1', 1, 1, '4', '', '', '')")
+        Using closer As New DialogCloser, main As frmQHUpdate = OpenMain()
+            Assert.Equal(101, Search(main, False).Count)
+            Upload(main, 101)
+            Assert.Equal("上传成功。", main.txtMsg.Text)
+            Assert.Equal(2, BradeRixWebClient.GetOrder("heng9admin", "123456", "LL01J1").Tables("OrderDet").Rows.Count)
             Assert.Empty(closer.Messages)
         End Using
     End Sub

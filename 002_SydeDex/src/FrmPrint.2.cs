@@ -31,7 +31,7 @@ namespace SydeDex
         }
         private void cmb_ztsize_SelectedIndexChanged(object sender, EventArgs e)
         {
-            if (cmb_zt.SelectedItem != null && txb_XMname.Text != "" && label_name_selected != 0)
+            if (cmb_ztsize.SelectedItem != null && txb_XMname.Text != "" && label_name_selected != 0)
             {
                 string Xname;
                 foreach (Control C in panel.Controls)

@@ -100,6 +100,9 @@ namespace SydeDex
             {
                 zzrd.Read();
                 string zss = Convert.ToString(zzrd["zzname"]);
+                // Closed here, while con_close still closes this reader's connection; the queries
+                // below open others.
+                clos(zzrd);
                 // Clearing first makes a paper name that is missing from the list show as nothing.
                 // Otherwise the previous template's paper would stay selected.
                 this.cmd_zz.SelectedIndex = -1;
@@ -897,16 +900,21 @@ namespace SydeDex
                         CLsql.getsqlcom(line);
                         CLsql.cmbAdd(cmb_mb, "tb_mb", 1);
                         // SelectedIndex 0 on an empty list throws ArgumentOutOfRangeException. The
-                        // catch then clears the combo, the ruler panel and the name.
+                        // catch then clears the combo, takes the canvas off the ruler panel and
+                        // clears the name; any other failure is shown.
                         this.cmb_mb.SelectedIndex = 0;
                     }
                 }
             }
-            catch (Exception)
+            catch (ArgumentOutOfRangeException) when (cmb_mb.Items.Count == 0)
             {
                 cmb_mb.Items.Clear();
-                pl_sz.Controls.Clear();
+                pl_sz.Controls.Remove(panel);
                 txb_mbName.Text = "";
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(ex.Message);
             }
 
         }

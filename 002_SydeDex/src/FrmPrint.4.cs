@@ -46,7 +46,6 @@ namespace SydeDex
         private void btnRight_MouseMove(object sender, MouseEventArgs e)//按住鼠标控制点大小改变控件大小
         {
             btn = (Button)sender;
-            btnRight.MouseMove += new MouseEventHandler(pl_sz_MouseMove);
 
         }
 
@@ -55,7 +54,8 @@ namespace SydeDex
         private void btnRight_MouseDown(object sender, MouseEventArgs e)
         {
             btn = (Button)sender;
-            btnRight.MouseDown += new MouseEventHandler(pl_sz_MouseMove);
+            // Attached on press and detached on release, as for btnLeft.
+            btnRight.MouseMove += new MouseEventHandler(pl_sz_MouseMove);
 
         }
 
@@ -348,50 +348,52 @@ namespace SydeDex
             bool wbs = true;//判断模板标示
             if (File.Exists(filename))
             {
-                StreamReader sw = new StreamReader(filename);//实列化打开文件
-                int zzid = 0;
-                // This local mbid hides the form's mbid field, so imported styles attach to the
-                // newly created template.
-                int mbid = 0;
-                while (!sw.EndOfStream)
+                using (StreamReader sw = new StreamReader(filename))//实列化打开文件
                 {
-
-                    string str1 = sw.ReadLine();
-                    if (zbs && str1 != "////")
-                    {
-                        zzid = insertZZ(str1);//得到纸id
-                        zbs = false;
-                    }
-                    else if (wbs && str1 != "////")
-                    {
-                        mbid = insertmb(str1, zzid);
-                        wbs = false;
-                    }
-                    else if (str1 != "////")
+                    int zzid = 0;
+                    // This local mbid hides the form's mbid field, so imported styles attach to the
+                    // newly created template.
+                    int mbid = 0;
+                    while (!sw.EndOfStream)
                     {
 
-                        // The fields are in DCmb's order:
-                        // xmid|ztid|size|underline|x|y|bold|xmsizeh|xmsizew|othername. Empty size,
-                        // underline or bold becomes 0, while xmid, x, y, xmsizeh and xmsizew must
-                        // parse as numbers.
-                        string[] sz = str1.Split('|');
-                        if (sz[2] == "")//如果大小列空则赋0
-                            sz[2] = "0";
-                        if (sz[3] == "")//如果下划线列空则赋0
-                            sz[3] = "0";
-                        if (sz[6] == "")//如果加粗列空则赋0
-                            sz[6] = "0";
+                        string str1 = sw.ReadLine();
+                        if (zbs && str1 != "////")
+                        {
+                            zzid = insertZZ(str1);//得到纸id
+                            zbs = false;
+                        }
+                        else if (wbs && str1 != "////")
+                        {
+                            mbid = insertmb(str1, zzid);
+                            wbs = false;
+                        }
+                        else if (str1 != "////")
+                        {
 
-                        str1 = "insert into tb_xmys (xmid,ztid,size,underline,x,y,bold,xmsizeh,xmsizew,othername,mbid) values ";//重写SQL语句
-                        str1 = str1 + "('" + Convert.ToInt32(sz[0]) + "','" + SqlText(sz[1]) + "','" + Convert.ToSingle(sz[2]) + "','" + SqlText(sz[3].ToString()) + "'," + "'" + Convert.ToInt32(sz[4]) + "','" + Convert.ToInt32(sz[5]) + "','" + SqlText(sz[6].ToString()) + "','" + Convert.ToSingle(sz[7]) + "','" + Convert.ToSingle(sz[8]) + "','" + SqlText(sz[9]) + "','" + mbid + "')";
-                        CLsql.getsqlcom(str1);
+                            // The fields are in DCmb's order:
+                            // xmid|ztid|size|underline|x|y|bold|xmsizeh|xmsizew|othername. Empty size,
+                            // underline or bold becomes 0, while xmid, x, y, xmsizeh and xmsizew must
+                            // parse as numbers.
+                            string[] sz = str1.Split('|');
+                            if (sz[2] == "")//如果大小列空则赋0
+                                sz[2] = "0";
+                            if (sz[3] == "")//如果下划线列空则赋0
+                                sz[3] = "0";
+                            if (sz[6] == "")//如果加粗列空则赋0
+                                sz[6] = "0";
+
+                            str1 = "insert into tb_xmys (xmid,ztid,size,underline,x,y,bold,xmsizeh,xmsizew,othername,mbid) values ";//重写SQL语句
+                            str1 = str1 + "('" + Convert.ToInt32(sz[0]) + "','" + SqlText(sz[1]) + "','" + Convert.ToSingle(sz[2]) + "','" + SqlText(sz[3].ToString()) + "'," + "'" + Convert.ToInt32(sz[4]) + "','" + Convert.ToInt32(sz[5]) + "','" + SqlText(sz[6].ToString()) + "','" + Convert.ToSingle(sz[7]) + "','" + Convert.ToSingle(sz[8]) + "','" + SqlText(sz[9]) + "','" + mbid + "')";
+                            CLsql.getsqlcom(str1);
+                        }
+
+
+
                     }
 
-
-
+                    sw.Close();
                 }
-
-                sw.Close();
             }
         }
 
@@ -469,8 +471,11 @@ namespace SydeDex
             if (sdr.HasRows)
             {
                 sdr.Read();
-                return Convert.ToInt32(sdr[0]);
+                int id = Convert.ToInt32(sdr[0]);
+                clos(sdr);
+                return id;
             }
+            clos(sdr);
             return -1;
         }
 

@@ -764,7 +764,9 @@ namespace SydeDex
                                             // into the SQL text. A name already in tb_paper is not
                                             // inserted again, and only the canvas is rebuilt.
                                             SqlDataReader sqlDataReader = CLsql.gettable("select * from tb_paper where zzname='" + txb_zz.Text.Trim().Replace("'", "''") + "'");
-                                            if (!sqlDataReader.Read())
+                                            bool known = sqlDataReader.Read();
+                                            clos(sqlDataReader);
+                                            if (!known)
                                             {
                                                 cmd_zz.Items.Add(txb_zz.Text.Trim());
                                                 // The first number goes to zsizeh and the second to
@@ -941,7 +943,7 @@ namespace SydeDex
                         control.Text = txb_othername.Text.Trim();
                         break;
                     }
-                    else
+                    else if (control.Name == label_name_selected + "")
                     {
                         control.AccessibleName = txb_othername.Text.Trim();
                         break;

@@ -82,19 +82,19 @@ namespace SydeDex
                 XmlElement xe = (XmlElement)xn1;
                 switch (xn1.Name)
                 {
-                    case "User":
+                    case "isRemember":
                         xe.InnerText = XMLRead.isRemember;
                         break;
-                    case "server":
+                    case "SName":
                         xe.InnerText = XMLRead.server;
                         break;
-                    case "datasource":
+                    case "DBName":
                         xe.InnerText = XMLRead.database;
                         break;
-                    case "uid":
+                    case "DBUser":
                         xn1.InnerText = XMLRead.Suid;
                         break;
-                    case "pwd":
+                    case "DBPass":
                         xn1.InnerText = XMLRead.Spwd;
                         break;
                     case "username":

@@ -55,9 +55,23 @@ public sealed class Designer : IDisposable
 
     public string[] Rows(string sql) => Query(sql).Rows.Cast<DataRow>().Select(r => string.Join("|", r.ItemArray)).ToArray();
 
+    /// <summary>The test's connections to the SQL stand-in that are open. A closed connection goes back to
+    /// the pool and is opened again, so the number grows only by connections left in use.</summary>
+    public static int OpenConnections() =>
+        System.IO.File.ReadAllLines("/proc/net/tcp").Skip(1).Select(l => l.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries))
+            .Count(f => f[2].EndsWith(":" + 14330.ToString("X4")) && f[3] == "01");
+
+    /// <summary>How many handlers a control's event (MouseMove, MouseDown, ...) has.</summary>
+    public static int Handlers(Control c, string name)
+    {
+        object key = (typeof(Control).GetField(name + "Event", Any) ?? typeof(Control).GetField("Event" + name, Any)).GetValue(null);
+        var list = (System.ComponentModel.EventHandlerList)typeof(System.ComponentModel.Component).GetProperty("Events", Any).GetValue(c);
+        return list[key]?.GetInvocationList().Length ?? 0;
+    }
+
     public static void Raise(Control c, string method, EventArgs e) =>
         typeof(Control).GetMethod(method, Any).Invoke(c, new object[] { e });
-    static MouseEventArgs At(int x, int y) => new MouseEventArgs(MouseButtons.Left, 1, x, y, 0);
+    public static MouseEventArgs At(int x, int y) => new MouseEventArgs(MouseButtons.Left, 1, x, y, 0);
 
     /// <summary>Clicks an item: the designer's handlers select it, PickBox's show its handles.</summary>
     public static void Pick(Control c)

@@ -112,6 +112,111 @@ public class DesignerTests
     }
 
     [Fact]
+    public void RenameReachesTheSelectedItemWhenAnotherControlIsFirst()
+    {
+        using (var d = new Designer("rename"))
+        {
+            d.Get<TextBox>("txb_mbName").Text = "发货单";
+            d.Call("txb_mbName_KeyDown", null, new KeyEventArgs(Keys.Return));
+            d.Get<ComboBox>("cmd_zz").SelectedItem = "订单卡>100*150";
+            d.Get<ToolStripMenuItem>("自定义项目ToolStripMenuItem").PerformClick();
+            d.Get<ToolStripMenuItem>("添加矩形ToolStripMenuItem").PerformClick();
+            Control custom = d.Canvas.Controls.OfType<Label>().Single(l => l.Text == "请在文本框中输入");
+            Designer.Pick(custom);
+            Designer.Pick(d.Canvas.Controls.OfType<PictureBox>().Single());   // its handles come first
+            d.Get<TextBox>("txb_othername").Text = "加急";
+            d.Enter("txb_othername", "txb_name_KeyPress");
+            Assert.Equal("加急", custom.Text);
+            Assert.DoesNotContain(d.Canvas.Controls.Cast<Control>(), c => c.AccessibleName == "加急");
+        }
+    }
+
+    [Fact]
+    public void DeletingTheLastTemplateKeepsTheRulerAndAFailedDeleteIsShown()
+    {
+        using (var d = new Designer("delete", "insert into tb_mb (mbname, zzid) values ('工单', 1)"))
+        {
+            d.Get<ComboBox>("cmb_mb").SelectedItem = "工单";
+            Panel ruler = d.Get<Panel>("pl_sz");
+            Assert.Contains(d.Canvas, ruler.Controls.Cast<Control>());
+            d.Click("btnDEL");
+            Assert.Equal(new[] { "是否确定删除？" }, d.Messages);
+            Assert.Empty(d.Get<ComboBox>("cmb_mb").Items);
+            Assert.Equal("", d.Get<TextBox>("txb_mbName").Text);
+            Assert.Equal(new[] { "btnLeft", "btnRight", "msp" }, ruler.Controls.Cast<Control>().Select(c => c.Name).OrderBy(n => n));
+
+            TestDatabase.Execute(d.Db, "insert into tb_mb (mbname, zzid) values ('新单', 1)");
+            d.Get<TextBox>("txb_mbName").Text = "新单";
+            TestDatabase.Execute(d.Db, "drop table tb_xmys");
+            d.Click("btnDEL");
+            Assert.Contains("tb_xmys", d.Messages.Last());
+            Assert.Equal("新单", d.Get<TextBox>("txb_mbName").Text);
+        }
+    }
+
+    [Fact]
+    public void OpeningATemplateTypingAPaperAndImportingGiveTheirConnectionsBack()
+    {
+        using (var d = new Designer("connections",
+            "insert into tb_mb (mbname, zzid, printcross, rowpicth) values ('工单', 1, 1, 1.5)",
+            "insert into tb_xmys (xmid, ztid, size, underline, x, y, bold, mbid, xmsizeh, xmsizew, othername) values (2, '宋体', 12, 1, 10, 20, 1, 1, 0, 0, '单号')"))
+        {
+            string file = Path.GetTempFileName();
+            File.WriteAllText(file, "订单卡>100*150\r\n////\r\n导入|1|1.5|||0|0\r\n////\r\n2|宋体|12|1|10|20|1|0|0|单号\r\n");
+            var steps = new Dictionary<string, Action>
+            {
+                ["open"] = () => { d.Get<ComboBox>("cmb_mb").SelectedIndex = -1; d.Get<ComboBox>("cmb_mb").SelectedItem = "工单"; },
+                ["paper"] = () => { d.Get<TextBox>("txb_zz").Text = "订单卡>100*150"; d.Enter("txb_zz", "txb_zz_KeyPress"); },
+                ["import"] = () => d.Form.DRMB(file),
+            };
+            foreach (var step in steps)
+            {
+                step.Value();   // the first run may add connections to the pool
+                int open = Designer.OpenConnections();
+                step.Value();
+                step.Value();
+                Assert.True(open == Designer.OpenConnections(), step.Key + ": " + open + " open before, " + Designer.OpenConnections() + " after");
+            }
+            Assert.Equal(3, d.Rows("select * from tb_mb where mbname like '%导入'").Length);
+            Assert.DoesNotContain(d.Messages, m => !m.StartsWith("确定设置纸张大小?"));
+        }
+    }
+
+    [Fact]
+    public void RulerMarkerFollowsTheMouseOnlyWhilePressed()
+    {
+        using (var d = new Designer("marker"))
+        {
+            Button right = d.Get<Button>("btnRight");
+            int wired = Designer.Handlers(right, "MouseMove");
+            for (int i = 0; i < 3; i++)
+                Designer.Raise(right, "OnMouseMove", Designer.At(i, 1));
+            Designer.Raise(right, "OnMouseDown", Designer.At(3, 1));
+            Assert.Equal(wired + 1, Designer.Handlers(right, "MouseMove"));
+            Designer.Raise(right, "OnMouseUp", Designer.At(3, 1));
+            Assert.Equal(wired, Designer.Handlers(right, "MouseMove"));
+            Assert.Equal(1, Designer.Handlers(right, "MouseDown"));
+        }
+    }
+
+    [Fact]
+    public void SettingsWrittenByWriteXmlAreReadBack()
+    {
+        Type xml = typeof(SydeDex.FrmPrint).Assembly.GetType("SydeDex.XMLRead");
+        string file = Path.GetTempFileName();
+        File.WriteAllText(file, "<?xml version=\"1.0\" encoding=\"utf-8\"?>\n<item>\n  <isRemember /><username /><uPwd />\n" +
+            "  <SName>old</SName>\n  <DBName>old</DBName>\n  <DBUser>old</DBUser>\n  <DBPass>old</DBPass>\n</item>\n");
+        foreach (var v in new Dictionary<string, string> { ["isRemember"] = "true", ["server"] = "127.0.0.1,1433", ["database"] = "lab", ["Suid"] = "sa", ["Spwd"] = "123" })
+            xml.GetField(v.Key).SetValue(null, v.Value);
+        xml.GetMethod("writeXML").Invoke(Activator.CreateInstance(xml), new object[] { file });
+        xml.GetField("isRemember").SetValue(null, "");
+
+        xml.GetMethod("xmlWAndR").Invoke(Activator.CreateInstance(xml), new object[] { file });
+        Assert.Equal("server=127.0.0.1,1433;database=lab;uid=sa;pwd=123;", xml.GetField("SQLconn_str").GetValue(null));
+        Assert.Equal("true", xml.GetField("isRemember").GetValue(null));
+    }
+
+    [Fact]
     public void ExportedTemplateImportsBesideTheOriginal()
     {
         using (var d = new Designer("export",

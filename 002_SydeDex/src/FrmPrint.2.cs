@@ -532,29 +532,38 @@ namespace SydeDex
             peL.AccessibleDescription = txb_lineL.Text + "*" + txb_width.Text;
         }
         /// <summary>
+        /// The index in MidList of the id the next page of PrintD prints.
+        /// </summary>
+        private int printIndex;
+        /// <summary>
         /// 打印操作
         /// </summary>
         private void PrintD_PrintPage(object sender, System.Drawing.Printing.PrintPageEventArgs e)
         {
             try
             {
-                // Each id in MidList gets its own factureno lookup, and orderID and MID are set
-                // before each Print call.
+                // Each id in MidList gets its own page and factureno lookup, and orderID and MID
+                // are set for that page.
                 if (ClassAddControl.MidList.Count > 0)
                 {
-                    for (int i = 0; i < ClassAddControl.MidList.Count; i++)
+                    for (int i = printIndex; i < ClassAddControl.MidList.Count; i++)
                     {
 
-                        SqlConnection SqlCon = new SqlConnection(ClassSQL.M_str_sqlcon);
-                        SqlCommand sqlcon = new SqlCommand("use heng9 select factureno from Mechanic where id = @id", SqlCon);
-                        sqlcon.Parameters.AddWithValue("@id", ClassAddControl.MidList[i]);
-                        SqlCon.Open();
-                        // ExecuteScalar returns null when no row matches, so orderID becomes null
-                        // for an unknown id.
-                        ClassAddControl.orderID = (string)sqlcon.ExecuteScalar();
-                        ClassAddControl.MID = Convert.ToInt32(ClassAddControl.MidList[i]);
-                        PrintD.Print();
-                        SqlCon.Close();
+                        using (SqlConnection SqlCon = new SqlConnection(ClassSQL.M_str_sqlcon))
+                        {
+                            SqlCommand sqlcon = new SqlCommand("use heng9 select factureno from Mechanic where id = @id", SqlCon);
+                            sqlcon.Parameters.AddWithValue("@id", ClassAddControl.MidList[i]);
+                            SqlCon.Open();
+                            // ExecuteScalar returns null when no row matches, so orderID becomes
+                            // null for an unknown id.
+                            ClassAddControl.orderID = (string)sqlcon.ExecuteScalar();
+                            ClassAddControl.MID = Convert.ToInt32(ClassAddControl.MidList[i]);
+                            // The next page goes on with the next id; the job ends after the last.
+                            printIndex = i + 1 < ClassAddControl.MidList.Count ? i + 1 : 0;
+                            e.HasMorePages = printIndex > 0;
+                            SqlCon.Close();
+                            return;
+                        }
                     }
                 }
                 else MessageBox.Show("空ID");
@@ -562,6 +571,7 @@ namespace SydeDex
             }
             catch (Exception ex)
             {
+                printIndex = 0;
                 string smp = ex.Message;
                 MessageBox.Show(smp);
             }

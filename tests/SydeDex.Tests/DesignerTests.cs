@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.Drawing.Printing;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -196,6 +197,42 @@ public class DesignerTests
             Designer.Raise(right, "OnMouseUp", Designer.At(3, 1));
             Assert.Equal(wired, Designer.Handlers(right, "MouseMove"));
             Assert.Equal(1, Designer.Handlers(right, "MouseDown"));
+        }
+    }
+
+    [Fact]
+    public void PrintingGivesEachOrderItsOwnPageInOneJob()
+    {
+        // The page handler looks the order numbers up in heng9, the program's database.
+        TestDatabase.Execute("heng9", "create table Mechanic (id int identity(1,1) primary key, FactureNo nvarchar(50))");
+        TestDatabase.Execute("heng9", "insert into Mechanic (FactureNo) values ('A1')");
+        TestDatabase.Execute("heng9", "insert into Mechanic (FactureNo) values ('A2')");
+        using (var d = new Designer("print"))
+        {
+            PrintDocument doc = d.Form.PrintD;
+            int jobs = 0, open = 0;
+            var pages = new List<string>();
+            doc.PrintController = new PreviewPrintController();
+            doc.BeginPrint += (s, e) =>
+            {
+                jobs++;
+                if (open > 0) throw new InvalidOperationException("a print job started inside another");
+                open++;
+            };
+            doc.EndPrint += (s, e) => open--;
+            doc.PrintPage += (s, e) => pages.Add(SydeDex.ClassAddControl.orderID);
+            SydeDex.ClassAddControl.MidList.AddRange(new[] { "1", "2" });
+            try
+            {
+                doc.Print();
+            }
+            finally
+            {
+                SydeDex.ClassAddControl.MidList.Clear();
+            }
+            Assert.Empty(d.Messages);
+            Assert.Equal(1, jobs);
+            Assert.Equal(new[] { "A1", "A2" }, pages);
         }
     }
 

@@ -140,6 +140,9 @@ namespace SydeDex
                     Gmb.gpi.DrawRectangle(rectPen, y, x, Width, Height); //画矩形
                 }
             }
+            readerDB.Close();
+            readerDB.Dispose();
+            Csql.con_close();
         }
         /// <summary>
         /// 打印条形码
@@ -163,6 +166,9 @@ namespace SydeDex
                     Gmb.gpi.DrawImage(imgTXM, y, x);
                 }
             }
+            readerDB.Close();
+            readerDB.Dispose();
+            Csql.con_close();
         }
         /// <summary>
         /// 打印二维码
@@ -187,6 +193,9 @@ namespace SydeDex
                     Gmb.gpi.DrawImage(imgEWM, y, x);
                 }
             }
+            readerDB.Close();
+            readerDB.Dispose();
+            Csql.con_close();
         }
       
         /// <summary>
@@ -198,6 +207,9 @@ namespace SydeDex
             string companyProperty = "select xmname,xmdata,ztid,size,underline,X,Y,bold,mbid from tb_xmys as ys" +
             " join  tb_xm as xm on ys.XMID=xm.XMID where ys.MBID='" + SqlText(Gmb.Mbid) + "' and xm.Lxid = 2 ";
             SqlDataReader readerDB = Csql.gettable(companyProperty);
+            // The lookups below open connections of their own in ClassSQL.MY_con, so this one is
+            // kept to be closed after the rows.
+            SqlConnection companyCon = ClassSQL.MY_con;
             if (readerDB.HasRows)//hasRows不包括第一行
             {
                 while (readerDB.Read())
@@ -233,14 +245,16 @@ namespace SydeDex
                                 {
                                     MemoryStream stream = new MemoryStream(mybyte, true);
                                     stream.Write(mybyte, 0, mybyte.Length);// 将mybyte写到内存流中
+                                    stream.Position = 0;
                                     img = new Bitmap(stream);
+                                    gp.DrawImage(img, y, x,10,10);
                                     stream.Close();
                                     stream.Dispose();
-                                    gp.DrawImage(img, y, x,10,10);
                                 }
                             }
                             readerBT.Close();
                             readerBT.Dispose();
+                            Csql.con_close();
                         }
                         else
                         {
@@ -253,11 +267,15 @@ namespace SydeDex
                             }
                             readerCP.Close();
                             readerCP.Dispose();
+                            Csql.con_close();
                         }
                     }
                 }
 
             }
+            readerDB.Close();
+            readerDB.Dispose();
+            companyCon.Close();
         }
 
         //直接打印
@@ -272,11 +290,6 @@ namespace SydeDex
             TXM(Gmb, POrder);
             EWM(Gmb, POrder);
             PrintCompany(Gmb);
-            // Entries pair index-for-index with information, so a new field goes into both at the
-            // same place. The internal-slip overload builds its own copy.
-            Object[] infoValues = new Object[] {POrder.OrderId,POrder.Hospital,POrder .Doctor,POrder .Patient,
-                POrder .AcceptDate,POrder .Sendtime,POrder .Remark,POrder .District,POrder .Sendman,POrder .BoxNo,
-                POrder .CustomNum,POrder .PrintdateTime,POrder .Operators,POrder.AllCount,POrder.DXprice,POrder.PlanDateTime,POrder.FinishDateTime };
             string SQLxmys = "select xmname,ztid,size,underline,X,Y,bold,mbid from tb_xmys as ys" +
             " join  tb_xm as xm on ys.XMID=xm.XMID where ys.MBID='" + SqlText(Gmb.Mbid) + "' and xm.Lxid in (1,4) ";
             SqlDataReader readerDB = Csql.gettable(SQLxmys);
@@ -295,15 +308,19 @@ namespace SydeDex
                     Font font = fontStyle(Gmb);
                     if (index >= 0)
                     {//如果是基本信息  比如"OrderId订单编号", "Hospital和诊所", "Doctor医生", "Patient患者", 
-                        // These conversions run for every basic-field row, not only dates. All
-                        // five dates must therefore parse whenever any basic field is on the
-                        // template.
-                        POrder.AcceptDate = TimeLX(POrder.AcceptDate, Gmb);
-                        POrder.FinishDateTime = TimeLX(POrder.FinishDateTime, Gmb);
-                        POrder.Sendtime = TimeLX(POrder.Sendtime, Gmb);
-                        POrder.PlanDateTime = TimeLX(POrder.PlanDateTime, Gmb);
-                        POrder.PrintdateTime = TimeLX(POrder.PrintdateTime, Gmb);
-                        POrder.DXprice = DentalLibrary.DXzh.NumGetStr(Convert.ToDouble(POrder.AllCount));
+                        // Only the field on this row is converted, so a date or total that the
+                        // template does not print may be empty.
+                        if (index == 4) POrder.AcceptDate = TimeLX(POrder.AcceptDate, Gmb);
+                        if (index == 16) POrder.FinishDateTime = TimeLX(POrder.FinishDateTime, Gmb);
+                        if (index == 5) POrder.Sendtime = TimeLX(POrder.Sendtime, Gmb);
+                        if (index == 15) POrder.PlanDateTime = TimeLX(POrder.PlanDateTime, Gmb);
+                        if (index == 11) POrder.PrintdateTime = TimeLX(POrder.PrintdateTime, Gmb);
+                        if (index == 14) POrder.DXprice = DentalLibrary.DXzh.NumGetStr(Convert.ToDouble(POrder.AllCount));
+                        // Entries pair index-for-index with information, so a new field goes into
+                        // both at the same place. The internal-slip overload builds its own copy.
+                        Object[] infoValues = new Object[] {POrder.OrderId,POrder.Hospital,POrder .Doctor,POrder .Patient,
+                            POrder .AcceptDate,POrder .Sendtime,POrder .Remark,POrder .District,POrder .Sendman,POrder .BoxNo,
+                            POrder .CustomNum,POrder .PrintdateTime,POrder .Operators,POrder.AllCount,POrder.DXprice,POrder.PlanDateTime,POrder.FinishDateTime };
                         string content = Convert.ToString(infoValues[index]);
                         Gmb.gpi.DrawString(content, font, Brushes.Black, y, x);
                     }
@@ -347,6 +364,9 @@ namespace SydeDex
 
                 }
             }
+            readerDB.Close();
+            readerDB.Dispose();
+            Csql.con_close();
         }
 
         //内退单模板
@@ -359,9 +379,6 @@ namespace SydeDex
             TXM(Gmb, POrder);
             EWM(Gmb, POrder);
             PrintCompany(Gmb);
-            Object[] infoValues = new Object[] {POrder.OrderId,POrder.Hospital,POrder .Doctor,POrder .Patient,
-                POrder .AcceptDate,POrder .Sendtime,POrder .Remark,POrder .District,POrder .Sendman,POrder .BoxNo,
-                POrder .CustomNum,POrder .PrintdateTime,POrder .Operators,POrder.AllCount,POrder.DXprice,POrder.PlanDateTime,POrder.FinishDateTime };
             string SQLxmys = "select xmname,ztid,size,underline,X,Y,bold,mbid from tb_xmys as ys" +
             " join  tb_xm as xm on ys.XMID=xm.XMID where ys.MBID='" + SqlText(Gmb.Mbid) + "' and xm.Lxid in (1,3) ";
             SqlDataReader readerDB = Csql.gettable(SQLxmys);
@@ -380,11 +397,15 @@ namespace SydeDex
                     Font font = fontStyle(Gmb);
                     if (index >= 0)
                     {//如果是基本信息  比如"医院名称", "医生姓名", "患者姓名", 
-                        POrder.AcceptDate = TimeLX(POrder.AcceptDate, Gmb);
-                        POrder.FinishDateTime = TimeLX(POrder.FinishDateTime, Gmb);
-                        POrder.Sendtime = TimeLX(POrder.Sendtime, Gmb);
-                        POrder.PlanDateTime = TimeLX(POrder.PlanDateTime, Gmb);
-                        POrder.PrintdateTime = TimeLX(POrder.PrintdateTime, Gmb);
+                        if (index == 4) POrder.AcceptDate = TimeLX(POrder.AcceptDate, Gmb);
+                        if (index == 16) POrder.FinishDateTime = TimeLX(POrder.FinishDateTime, Gmb);
+                        if (index == 5) POrder.Sendtime = TimeLX(POrder.Sendtime, Gmb);
+                        if (index == 15) POrder.PlanDateTime = TimeLX(POrder.PlanDateTime, Gmb);
+                        if (index == 11) POrder.PrintdateTime = TimeLX(POrder.PrintdateTime, Gmb);
+                        if (index == 14) POrder.DXprice = DentalLibrary.DXzh.NumGetStr(Convert.ToDouble(POrder.AllCount));
+                        Object[] infoValues = new Object[] {POrder.OrderId,POrder.Hospital,POrder .Doctor,POrder .Patient,
+                            POrder .AcceptDate,POrder .Sendtime,POrder .Remark,POrder .District,POrder .Sendman,POrder .BoxNo,
+                            POrder .CustomNum,POrder .PrintdateTime,POrder .Operators,POrder.AllCount,POrder.DXprice,POrder.PlanDateTime,POrder.FinishDateTime };
                         string content = Convert.ToString(infoValues[index]);
                         Gmb.gpi.DrawString(content, font, Brushes.Black, y, x);
                     }
@@ -426,6 +447,9 @@ namespace SydeDex
                     }
                 }
             }
+            readerDB.Close();
+            readerDB.Dispose();
+            Csql.con_close();
         }
         /// <summary>
         /// 打印内容,如果为ZDname为产品||牙位||牙位汇总进行调用方法
@@ -471,14 +495,16 @@ namespace SydeDex
             }
         }
         /// <summary>
-        /// Reformats a date by the template's date format without zero padding. 2024-03-05 gives
-        /// "2024-3-5", "3-5-2024", "2024-3" or "3-5". "YYYY-MM-DD 0:00:00" returns the input
-        /// unchanged, and an unknown format gives "9999-1-1". Null parses to DateTime.MinValue; an
-        /// empty or unparsable string throws.
+        /// Reformats a date by the template's date format, the first five without zero padding.
+        /// 2024-03-05 gives "2024-3-5", "3-5-2024", "2024-3" or "3-5"; the others print as the
+        /// designer names them, such as "2024/03/05" or "05-Mar-2024". "YYYY-MM-DD 0:00:00" returns
+        /// the input unchanged, and an unknown format gives "9999-1-1". Null parses to
+        /// DateTime.MinValue; an empty or unparsable string throws.
         /// </summary>
         private string TimeLX(string oldTime, GetMBModel Gmb)
         {
             DateTime time = Convert.ToDateTime(oldTime);
+            string[] months = { "0", "Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sept", "Oct", "Nov", "Dec" };
             string newTime = "9999-1-1";
             switch (Gmb.TimeLX)
             {
@@ -496,6 +522,39 @@ namespace SydeDex
                     break;
                 case "MM-DD":
                     newTime = time.Month + "-" + time.Day;
+                    break;
+                case "YYYY/MM/DD":
+                    newTime = time.Year + time.ToString("'/'MM'/'dd");
+                    break;
+                case "YYYY年MM月DD日":
+                    newTime = time.Year + "年" + time.Month + "月" + time.Day + "日";
+                    break;
+                case "MM/DD/YYYY":
+                    newTime = time.ToString("MM'/'dd'/'") + time.Year;
+                    break;
+                case "DD-MM-YYYY":
+                    newTime = time.ToString("dd-MM-") + time.Year;
+                    break;
+                case "DD/MM/YYYY":
+                    newTime = time.ToString("dd'/'MM'/'") + time.Year;
+                    break;
+                case "YYYYMMDD":
+                    newTime = time.Year + time.ToString("MMdd");
+                    break;
+                case "YYMMDD":
+                    newTime = time.Year.ToString().Substring(2) + time.ToString("MMdd");
+                    break;
+                case "DD-英文月份-YYYY":
+                    newTime = time.ToString("dd-") + months[time.Month] + "-" + time.Year;
+                    break;
+                case "DD/英文月份/YYYY":
+                    newTime = time.ToString("dd'/'") + months[time.Month] + "/" + time.Year;
+                    break;
+                case "英文月份-DD-YYYY":
+                    newTime = months[time.Month] + time.ToString("-dd-") + time.Year;
+                    break;
+                case "英文月份/DD/YYYY":
+                    newTime = months[time.Month] + time.ToString("'/'dd'/'") + time.Year;
                     break;
                 default: break;
             }

@@ -84,7 +84,7 @@ namespace SydeDex
                         printTime = DateTime.Now.ToShortDateString();
                         break;
                     case "YYYY-MM-DD 0:00:00":
-                        printTime = DateTime.Now.ToShortDateString() + DateTime.Now.ToLongTimeString();
+                        printTime = DateTime.Now.ToShortDateString() + " " + DateTime.Now.ToLongTimeString();
                         break;
                     case "MM-DD-YYYY":
                         // Month and day are not zero-padded: month 3, day 5 gives "3-5-" followed
@@ -131,7 +131,7 @@ namespace SydeDex
         public void my()
         {
             XMLRead i_Read = new XMLRead();
-            i_Read.xmlWAndR("regedited.xml");
+            i_Read.xmlWAndR(Application.StartupPath + "/regedit.xml");
 
             ClassSQL.M_str_sqlcon = XMLRead.SQLconn_str;
 
@@ -177,11 +177,11 @@ namespace SydeDex
                               
                 // 20121121b 纸张大小必须在PrintPage中设置，这样才有效
                 // 20121212 height=1480  width=1050
-                int width = Convert.ToInt32(Convert.ToSingle(All[0][12]) * 25.4 / 100);
-                // Template sizes, both height here and width above, are multiplied by 0.254, and
-                // PaperSize reads the result as hundredths of an inch. A stored width of 1050
-                // gives 266.7, rounded to 267, about 2.67 in.
-                int height = Convert.ToInt32(Convert.ToSingle(All[0][11]) * 25.4 / 100);
+                int width = Convert.ToInt32(Convert.ToSingle(All[0][12]) / 25.4 * 100);
+                // Template sizes, both height here and width above, are in millimetres, and
+                // PaperSize takes hundredths of an inch. A stored width of 150 gives 590.6, rounded
+                // to 591, about 5.91 in.
+                int height = Convert.ToInt32(Convert.ToSingle(All[0][11]) / 25.4 * 100);
                 MyPrintD.DefaultPageSettings.PaperSize = new PaperSize("Custom", width, height);
                 // From here on all template positions, sizes, pen widths and font heights are in
                 // millimetres.
@@ -320,7 +320,7 @@ namespace SydeDex
 
                                     if (str1[1] == "capname" && str1[2] == "value3")
                                     {
-                                        SqlConnection sqlCon2 = new SqlConnection("server=.;database=lanrilia9;uid=sa;pwd=<password>");
+                                        SqlConnection sqlCon2 = new SqlConnection(ClassSQL.M_str_sqlcon);
                                         sqlCon2.Open();
                                         sql = " select " + str1[2] + " from systemset where kind=@kind";
                                         SqlCommand sqlCmd2 = new SqlCommand(sql, sqlCon2);
@@ -338,12 +338,13 @@ namespace SydeDex
                                             {
                                                 MemoryStream memory = new MemoryStream(b3, true);
                                                 memory.Write(b3, 0, b3.Length);
+                                                memory.Position = 0;
                                                 Image image = new Bitmap(memory);
-                                                memory.Close();
-                                                memory.Dispose();
                                                 // The logo is always scaled to a 10 by 10 mm box,
                                                 // whatever the template width and height.
                                                 g.DrawImage(image, Left, Top, 10, 10);
+                                                memory.Close();
+                                                memory.Dispose();
                                             }
                                         }
                                         sqlCon2.Close();
@@ -446,10 +447,10 @@ namespace SydeDex
                     // Each call of this handler prints only MidList[0] and then removes it, so the
                     // loop above never gets past its first pass. HasMorePages makes the print
                     // system call the handler again for the next order. After the last order,
-                    // MidList is pointed back at MidListCopy.
+                    // MidList is refilled from MidListCopy, so the next job prints the same orders.
                     if (MidList.Count <= 0)
                     {
-                        MidList = MidListCopy;
+                        MidList = new List<string>(MidListCopy);
                         e.HasMorePages = false;
                         return;
                     }

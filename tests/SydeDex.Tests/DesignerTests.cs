@@ -1,13 +1,17 @@
 using System;
 using System.Collections.Generic;
+using System.Data.SqlClient;
 using System.Drawing;
+using System.Drawing.Imaging;
 using System.Drawing.Printing;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 using Xunit;
 
-// SydeDex's designer window: papers, templates and their items, on a Drarolio.sql database.
+// SydeDex's designer window: papers, templates and their items, on a Drarolio.sql database; and
+// its two print engines (ClassAddControl's card, GetFormwork's slips) on such templates.
 public class DesignerTests
 {
     static ToolStripMenuItem Item(ToolStripMenuItem menu, string text) =>
@@ -312,5 +316,125 @@ public class DesignerTests
         {
             Environment.CurrentDirectory = cwd;
         }
+    }
+
+    /// <summary>A white page drawn on in millimetres, a millimetre a pixel (25.4 dpi).</summary>
+    static Bitmap Page(Action<Graphics> draw, int w, int h)
+    {
+        var b = new Bitmap(w, h);
+        b.SetResolution(25.4f, 25.4f);
+        using (var g = Graphics.FromImage(b))
+        {
+            g.Clear(Color.White);
+            g.PageUnit = GraphicsUnit.Millimeter;
+            draw(g);
+        }
+        return b;
+    }
+
+    /// <summary>Same pixels in the box (mm), with some ink there.</summary>
+    static bool Same(Bitmap a, Bitmap b, int x, int y, int w, int h)
+    {
+        bool ink = false;
+        for (int i = x; i < x + w; i++)
+            for (int j = y; j < y + h; j++)
+            {
+                if (a.GetPixel(i, j) != b.GetPixel(i, j)) return false;
+                ink |= a.GetPixel(i, j).ToArgb() != Color.White.ToArgb();
+            }
+        return ink;
+    }
+
+    [Fact]
+    public void CardSizesItsPaperPrintsTheLogoAndTimeAndPrintsAgain()
+    {
+        string db = TestDatabase.Create("card");
+        // 订单卡 (150 by 100 mm) with the logo at top 10, left 20 and the print time below it.
+        TestDatabase.Execute(db, "insert into mechanic (FactureNo) values ('F1')\n" +
+            "insert into tb_mb (mbname, zzid, timelx) values ('卡', 1, 'YYYY-MM-DD 0:00:00')\n" +
+            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (43, '宋体', 9, 10, 20, 1)\n" +
+            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (13, '宋体', 9, 40, 5, 1)");
+        using (var logo = new MemoryStream())
+        using (var con = new SqlConnection(TestDatabase.ConnectionString(db)))
+        {
+            using (var black = new Bitmap(20, 20))
+            {
+                using (var g = Graphics.FromImage(black)) g.Clear(Color.Black);
+                black.Save(logo, ImageFormat.Png);
+            }
+            con.Open();
+            var insert = new SqlCommand("insert into systemset (Kind, value3) values ('capname', @logo)", con);
+            insert.Parameters.Add("@logo", System.Data.SqlDbType.Image).Value = logo.ToArray();
+            insert.ExecuteNonQuery();
+        }
+        SydeDex.ClassAddControl.MBid = 1;
+        SydeDex.ClassAddControl.MidList = new List<string> { "1" };
+        SydeDex.ClassAddControl.MidListCopy = new List<string> { "1" };
+        var card = new SydeDex.ClassAddControl();
+        card.my();
+        bool more = true;
+        Func<Bitmap> job = () => Page(g =>
+        {
+            var e = new PrintPageEventArgs(g, Rectangle.Empty, Rectangle.Empty, card.MyPrintD.DefaultPageSettings);
+            card.MyPrintD_PrintPage(card.MyPrintD, e);
+            more = e.HasMorePages;
+        }, 150, 100);
+        for (int i = 0; i < 3; i++)
+        {
+            Bitmap page = job();
+            Assert.False(more);
+            Assert.Equal(Color.Black.ToArgb(), page.GetPixel(25, 15).ToArgb());
+            Assert.Equal(new[] { "1" }, SydeDex.ClassAddControl.MidListCopy);
+        }
+        // Without a printer Mono's getter throws; the field holds what the page set: 150 by 100 mm
+        // in hundredths of an inch.
+        var paper = (PaperSize)typeof(PageSettings).GetField("paperSize", BindingFlags.NonPublic | BindingFlags.Instance)
+            .GetValue(card.MyPrintD.DefaultPageSettings);
+        Assert.Equal(new[] { 591, 394 }, new[] { paper.Width, paper.Height });
+        string time = (string)typeof(SydeDex.ClassAddControl).GetMethod("timelx", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(card, null);
+        Assert.StartsWith(DateTime.Now.ToShortDateString() + " ", time);
+    }
+
+    [Fact]
+    public void SlipsPrintFormattedDatesAndTheAmountInWordsAndGiveBackTheirConnections()
+    {
+        string db = TestDatabase.Create("slip");
+        // Two connections at most, waited for 2 s (the password ends the connection string).
+        string regedit = Path.Combine(Application.StartupPath, "regedit.xml");
+        File.WriteAllText(regedit, File.ReadAllText(regedit).Replace("<DBPass>123<", "<DBPass>123;Max Pool Size=2;Connect Timeout=2<"));
+        // 收模日期, 大写金额, 内返时间 and the company's name and phone in 宋体 9 at (top, left);
+        // a box, a barcode and a QR code at the bottom.
+        string sql = "insert into tb_mb (mbname, zzid, timelx) values ('单', 1, 'YYYY/MM/DD')\n" +
+            "insert into systemset (Kind, Value1) values ('CapName', '华齿科技')\n" +
+            "insert into systemset (Kind, Value1) values ('CapTel', '0755-1')\n" +
+            "insert into tb_xmys (xmid, x, y, mbid, xmsizeh, xmsizew) values (1, 86, 5, 1, 10, 20)\n" +
+            "insert into tb_xmys (xmid, ztid, x, y, mbid, xmsizeh, xmsizew) values (-2, 'Code 128', 86, 40, 1, 10, 40)\n" +
+            "insert into tb_xmys (xmid, x, y, mbid) values (66, 86, 100, 1)\n";
+        foreach (var i in new[] { (6, 5), (16, 21), (50, 37), (40, 53), (41, 69) })
+            sql += $"insert into tb_xmys (xmid, ztid, size, x, y, mbid) values ({i.Item1}, '宋体', 9, {i.Item2}, 5, 1)\n";
+        TestDatabase.Execute(db, sql);
+        var order = new SydeDex.PrintOrderModel();
+        Func<Action<SydeDex.GetMBModel>, Bitmap> slip = print =>
+        {
+            // Dates not on the template may be empty, as for an order not yet finished.
+            order.OrderId = "F24050601"; order.AcceptDate = "2024-05-06 09:00"; order.AllCount = "360";
+            order.FinishDateTime = ""; order.PlanDateTime = ""; order.Sendtime = ""; order.DXprice = "";
+            return Page(g => print(new SydeDex.GetMBModel { Mbid = 1, gpi = g }), 150, 100);
+        };
+        var direct = slip(m => new SydeDex.GetFormwork().OrderDirect(m, order, new DentalLibrary.PrintRedoModel()));
+        var inside = slip(m => new SydeDex.GetFormwork().OrderDirect(m, order, new SydeDex.PrintInternalModel { InternalDateTime = "2024-05-10" }));
+        var expected = Page(g =>
+        {
+            var f = new Font("宋体", 9);
+            string[] texts = { "2024/05/06", DentalLibrary.DXzh.NumGetStr(360), "2024/05/10", "华齿科技", "0755-1" };
+            for (int i = 0; i < texts.Length; i++)
+                g.DrawString(texts[i], f, Brushes.Black, 5, 5 + 16 * i);
+        }, 150, 100);
+        foreach (int top in new[] { 5, 21, 53, 69 })
+        {
+            Assert.True(Same(direct, expected, 5, top, 60, 14), "direct slip, top " + top);
+            Assert.True(Same(inside, expected, 5, top, 60, 14), "internal slip, top " + top);
+        }
+        Assert.True(Same(inside, expected, 5, 37, 60, 14), "内返时间");
     }
 }

@@ -106,6 +106,8 @@ namespace SydeDex
                 // above yields an empty string.
                 printTime = DateTime.Now.ToShortDateString();
             }
+            drtimelx.Close();
+            classsql.con_close();
 
             return printTime;
         }
@@ -157,6 +159,8 @@ namespace SydeDex
                 // previous page, or 1.5, stays in use.
                 RowPicth = Convert.ToSingle(dr[0]);
             }
+            dr.Close();
+            classsql.con_close();
             #endregion
             #region 母版数据不为空
             int row = ds.Tables["v_dy"].Rows.Count;
@@ -259,11 +263,14 @@ namespace SydeDex
                                         {
                                             // continue skips to the next template element, so a
                                             // field with no data leaves its place blank.
+                                            drH.Close();
+                                            classsql.con_close();
                                             continue;
                                         }
                                         drH.Read();
                                         g.DrawString(Convert.ToString(drH[0]), ft, Brushes.Black, Left, Top);
                                         drH.Dispose();
+                                        classsql.con_close();
                                     }
                                     break;
 
@@ -286,6 +293,8 @@ namespace SydeDex
                                         SqlDataReader dr1 = classsql.gettable(sql);
                                         if (!dr1.HasRows)
                                         {
+                                            dr1.Close();
+                                            classsql.con_close();
                                             continue;
                                         }
                                         else
@@ -297,6 +306,8 @@ namespace SydeDex
                                                 hang++;
                                                 toothposition2.Add(Convert.ToString(dr1[0]));
                                             }
+                                            dr1.Close();
+                                            classsql.con_close();
                                         }
                                     }
                                     else
@@ -309,10 +320,16 @@ namespace SydeDex
                                             {
                                                 dr2.Read();
                                                 string[] tops = Convert.ToString(dr2[0]).Split(Convert.ToChar(','));
+                                                // Closed before Mdetail, whose own query takes
+                                                // ClassSQL.MY_con.
+                                                dr2.Close();
+                                                classsql.con_close();
                                                 // Each diagram takes (hjH + 1.75) * RowPicth. With a
                                                 // 4 mm font and RowPicth 1.5 that is 8.625 mm.
                                                 Mdetail(Left, Top + (hjH + 1.75F) * RowPicth * m, tops, ft, e.Graphics);
                                             }
+                                            dr2.Close();
+                                            classsql.con_close();
                                         }
                                     }
                                     break;
@@ -359,6 +376,8 @@ namespace SydeDex
                                      g.DrawString(Convert.ToString(dr3[0]), ft, Brushes.Black, Left, Top);
 
                                  }
+                                 dr3.Close();
+                                 classsql.con_close();
                                     }
                                     break;
                                 case "custom":
@@ -516,6 +535,8 @@ namespace SydeDex
                     b = true;
                 }
             }
+            drs.Close();
+            classsql.con_close();
             float Height = toothFont.GetHeight(g);
             
             if (b)

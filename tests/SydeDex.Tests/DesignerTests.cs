@@ -345,15 +345,29 @@ public class DesignerTests
         return ink;
     }
 
+    /// <summary>Two connections at most, waited for 2 s (regedit.xml's password ends the connection string).</summary>
+    static void TwoConnections()
+    {
+        string regedit = Path.Combine(Application.StartupPath, "regedit.xml");
+        File.WriteAllText(regedit, File.ReadAllText(regedit).Replace("<DBPass>123<", "<DBPass>123;Max Pool Size=2;Connect Timeout=2<"));
+    }
+
     [Fact]
     public void CardSizesItsPaperPrintsTheLogoAndTimeAndPrintsAgain()
     {
         string db = TestDatabase.Create("card");
-        // 订单卡 (150 by 100 mm) with the logo at top 10, left 20 and the print time below it.
-        TestDatabase.Execute(db, "insert into mechanic (FactureNo) values ('F1')\n" +
+        TwoConnections();
+        // 订单卡 (150 by 100 mm) with the logo at top 10, left 20, the print time below it, and an
+        // order field, a product field, its chart and the company's name.
+        TestDatabase.Execute(db, "insert into mechanic (FactureNo, HName) values ('F1', '和平医院')\n" +
+            "insert into mdetail (MID, ToothKind, TPosition) values (1, '全冠', '21')\n" +
             "insert into tb_mb (mbname, zzid, timelx) values ('卡', 1, 'YYYY-MM-DD 0:00:00')\n" +
             "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (43, '宋体', 9, 10, 20, 1)\n" +
-            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (13, '宋体', 9, 40, 5, 1)");
+            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (13, '宋体', 9, 40, 5, 1)\n" +
+            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (3, '宋体', 9, 50, 5, 1)\n" +
+            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (33, '宋体', 9, 60, 5, 1)\n" +
+            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (38, '宋体', 9, 60, 80, 1)\n" +
+            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (40, '宋体', 9, 80, 5, 1)");
         using (var logo = new MemoryStream())
         using (var con = new SqlConnection(TestDatabase.ConnectionString(db)))
         {
@@ -363,7 +377,7 @@ public class DesignerTests
                 black.Save(logo, ImageFormat.Png);
             }
             con.Open();
-            var insert = new SqlCommand("insert into systemset (Kind, value3) values ('capname', @logo)", con);
+            var insert = new SqlCommand("insert into systemset (Kind, Value1, value3) values ('CapName', '华齿科技', @logo)", con);
             insert.Parameters.Add("@logo", System.Data.SqlDbType.Image).Value = logo.ToArray();
             insert.ExecuteNonQuery();
         }
@@ -399,9 +413,7 @@ public class DesignerTests
     public void SlipsPrintFormattedDatesAndTheAmountInWordsAndGiveBackTheirConnections()
     {
         string db = TestDatabase.Create("slip");
-        // Two connections at most, waited for 2 s (the password ends the connection string).
-        string regedit = Path.Combine(Application.StartupPath, "regedit.xml");
-        File.WriteAllText(regedit, File.ReadAllText(regedit).Replace("<DBPass>123<", "<DBPass>123;Max Pool Size=2;Connect Timeout=2<"));
+        TwoConnections();
         // 收模日期, 大写金额, 内返时间 and the company's name and phone in 宋体 9 at (top, left);
         // a box, a barcode and a QR code at the bottom.
         string sql = "insert into tb_mb (mbname, zzid, timelx) values ('单', 1, 'YYYY/MM/DD')\n" +

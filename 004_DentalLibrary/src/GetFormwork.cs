@@ -342,6 +342,9 @@ namespace DentalLibrary
                   Graphics g = Gmb.gpi;
                   string sd = "select xmname,xmdata,ztid,size,underline,X,Y,bold,mbid from tb_xmys as ys join  tb_xm as xm on ys.XMID=xm.XMID where ys.MBID='" + SqlLiteral(Gmb.Mbid) + "' and xm.Lxid = 2 ";//固定
                   SqlDataReader dr_company = Csql.gettable(sd);
+                  // The lookups below open connections of their own in ClassSQL.MY_con, so this one
+                  // is kept to be closed after the rows.
+                  SqlConnection companyCon = ClassSQL.MY_con;
 
 
                   while (dr_company.Read())
@@ -407,7 +410,7 @@ namespace DentalLibrary
                   }
                   dr_company.Close();
                   dr_company.Dispose();
-                  Csql.con_close();
+                  companyCon.Close();
               }
               #endregion
         #endregion

@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.IO;
+using System.Windows.Forms;
 using DentalLibrary;
 using Xunit;
 using ZXing;
@@ -40,6 +42,25 @@ public class InternalRedoTests
         }, 400, 300);
         foreach (var i in items)
             Assert.True(Page.Same(slip, expected, i.Item3, i.Item2, 140, 20), "item " + i.Item1);
+    }
+
+    [Fact]
+    public void CompanyItemsGiveBackTheirConnection()
+    {
+        string db = TestDatabase.Create("company_slip");
+        // Two connections at most, waited for 2 s (regedit.xml's password ends the connection string).
+        string regedit = Path.Combine(Application.StartupPath, "regedit.xml");
+        File.WriteAllText(regedit, File.ReadAllText(regedit).Replace("<DBPass>123<", "<DBPass>123;Max Pool Size=2;Connect Timeout=2<"));
+        TestDatabase.Execute(db, "insert into tb_mb (mbname, zzid) values ('单', 1)\n" +
+            "insert into systemset (Kind, Value1) values ('CapName', '华齿科技')\n" +
+            "insert into tb_xmys (xmid, ztid, size, x, y, mbid) values (40, '宋体', 9, 5, 5, 1)");
+        var expected = Page.Draw(g => g.DrawString("华齿科技", new Font("宋体", 9), Brushes.Black, 5, 5), 100, 50);
+        for (int i = 0; i < 3; i++)
+        {
+            var slip = Page.Draw(g => new GetFormwork().OrderDirect(new GetMBModel { Mbid = 1, gpi = g },
+                new PrintOrderModel { MID = 1, Product = new List<Product>() }, new PrintInternalModel()), 100, 50);
+            Assert.True(Page.Same(slip, expected, 5, 5, 40, 10), "print " + i);
+        }
     }
 
     [Fact]

@@ -328,8 +328,11 @@ namespace SydeDex
                                                 // 4 mm font and RowPicth 1.5 that is 8.625 mm.
                                                 Mdetail(Left, Top + (hjH + 1.75F) * RowPicth * m, tops, ft, e.Graphics);
                                             }
-                                            dr2.Close();
-                                            classsql.con_close();
+                                            else
+                                            {
+                                                dr2.Close();
+                                                classsql.con_close();
+                                            }
                                         }
                                     }
                                     break;

@@ -95,14 +95,18 @@ Public Class CardTests
         SqlCommandExecute("insert into tb_mb (mbid, mbname, mblx) values (0, '订单卡', 1)")
         Using closer As New DialogCloser, main As frmQHUpdate = OrdersTests.OpenMain()
             OrdersTests.Search(main, False)
-            ' Stops a preview that keeps asking for pages.
-            Dim pages As Integer = 0
+            ' Stops a print that keeps asking for pages, in the preview or in the print below.
+            Dim printed As Integer = 0
             AddHandler main.Pdoc.PrintPage, Sub(sender As Object, e As PrintPageEventArgs)
-                                                pages += 1
-                                                If pages = 20 Then e.HasMorePages = False
+                                                printed += 1
+                                                If printed = 20 Then e.HasMorePages = False
                                             End Sub
             Raise(main, "cmdPrintCard_Click")
-            Assert.Equal(1, pages)
+            ' Whether the preview asked for its pages before it was closed depends on the machine,
+            ' so the pages are counted from a print of the document itself.
+            printed = 0
+            Assert.Single(Pages(main))
+            Assert.Equal(1, printed)
             Assert.Equal("未指定打印格式，请在本机设置中进行指定！", main.txtMsg.Text)
             Assert.Equal({"未指定打印格式，请在本机设置中进行指定！", "PrintPreviewDialog1"}, closer.Messages)
         End Using

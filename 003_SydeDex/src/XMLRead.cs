@@ -55,9 +55,9 @@ namespace SydeDex
             // The root element must be named "item", or root is null and reading its children
             // throws.
             XmlNode root = xmlDoc.SelectSingleNode("item");
-            XmlNodeList nodeTitios = root.ChildNodes;
+            XmlNodeList nodes = root.ChildNodes;
 
-            foreach (XmlNode node in nodeTitios)
+            foreach (XmlNode node in nodes)
             {
                 // Empty elements are skipped, so the matching static field keeps whatever value it
                 // had before this call.
@@ -112,9 +112,9 @@ namespace SydeDex
             xmlDoc.Load(xmldocname);
 
             XmlNode root = xmlDoc.SelectSingleNode("item");
-            XmlNodeList nodeTitios = root.ChildNodes;
+            XmlNodeList nodes = root.ChildNodes;
            
-            foreach (XmlNode node in nodeTitios)
+            foreach (XmlNode node in nodes)
             {
                 // Each child of the root is cast to an element, so a comment or text node directly
                 // under the root throws here.

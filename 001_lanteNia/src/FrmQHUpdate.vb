@@ -541,8 +541,8 @@ Public Class frmQHUpdate
             Call initData()
             Dim orderRow As DataRow
             Dim orderDetRow As DataRow
-            Dim TempCheckCodeSN As String = ""
-            Dim strBillCode As String = ""
+            Dim strUp As String = ""
+            Dim strDown As String = ""
             Dim strRetrun As String
             Dim strOrderID As String
 
@@ -569,9 +569,9 @@ Public Class frmQHUpdate
                 orderDetRow("ToothCaption") = dgvContent.Rows(intRow).Cells(10).Value
                 orderDetRow("Quantity") = dgvContent.Rows(intRow).Cells(11).Value
                 orderDetRow("MaterialBH") = dgvContent.Rows(intRow).Cells(12).Value
-                orderDetRow("Positions") = ChrToPos(dgvContent.Rows(intRow).Cells(13).Value, TempCheckCodeSN, strBillCode)
-                orderDetRow("ShangE") = TempCheckCodeSN
-                orderDetRow("XiaE") = strBillCode
+                orderDetRow("Positions") = ChrToPos(dgvContent.Rows(intRow).Cells(13).Value, strUp, strDown)
+                orderDetRow("ShangE") = strUp
+                orderDetRow("XiaE") = strDown
                 orderDetRow("Remark") = dgvContent.Rows(intRow).Cells(14).Value
                 orderDetTable.Rows.Add(orderDetRow)
                 intRow += 1
@@ -601,8 +601,8 @@ Public Class frmQHUpdate
             Call initData()
             Dim orderRow As DataRow
             Dim orderDetRow As DataRow
-            Dim TempCheckCodeSN As String = ""
-            Dim strBillCode As String = ""
+            Dim strUp As String = ""
+            Dim strDown As String = ""
             Dim strRetrun As String
             Dim strOrderID As String
 
@@ -628,9 +628,9 @@ Public Class frmQHUpdate
                 orderDetRow("ToothCaption") = dgvContent.Rows(intRow).Cells(10).Value
                 orderDetRow("Quantity") = dgvContent.Rows(intRow).Cells(11).Value
                 orderDetRow("MaterialBH") = dgvContent.Rows(intRow).Cells(12).Value
-                orderDetRow("Positions") = ChrToPos(getToothPositionArr(dgvContent.Rows(intRow).Cells(13).Value), TempCheckCodeSN, strBillCode)
-                orderDetRow("ShangE") = TempCheckCodeSN
-                orderDetRow("XiaE") = strBillCode
+                orderDetRow("Positions") = ChrToPos(getToothPositionArr(dgvContent.Rows(intRow).Cells(13).Value), strUp, strDown)
+                orderDetRow("ShangE") = strUp
+                orderDetRow("XiaE") = strDown
                 orderDetRow("Remark") = dgvContent.Rows(intRow).Cells(14).Value
                 orderDetTable.Rows.Add(orderDetRow)
                 intRow += 1

@@ -223,7 +223,7 @@ Module modFunction
     ''' the result, and a missing osql.exe or script shows a message box and returns False.
     ''' </summary>
     Public Function CreateDataBase(ByVal UserName As String, ByVal Pwd As String, ByVal Sever As String, ByVal dbName As String) As Boolean
-        Dim bagRest As Boolean = False
+        Dim bolResult As Boolean = False
         Dim ChengZhuCon As Process = New Process
         ChengZhuCon.StartInfo.FileName = "osql.exe"
         ChengZhuCon.StartInfo.UseShellExecute = False
@@ -245,12 +245,12 @@ Module modFunction
             ChengZhuCon.StandardOutput.ReadToEnd()  ''获取命令执行
             ChengZhuCon.WaitForExit()
             ChengZhuCon.Close()
-            bagRest = True
+            bolResult = True
         Catch ex As Exception
             MsgBox(ex.Message)
 
         End Try
-        Return bagRest
+        Return bolResult
     End Function
 
     ''' <summary>

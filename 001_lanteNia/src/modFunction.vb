@@ -231,9 +231,8 @@ Module modFunction
         ChengZhuCon.StartInfo.RedirectStandardOutput = True
         ChengZhuCon.StartInfo.RedirectStandardError = True
         ChengZhuCon.StartInfo.CreateNoWindow = True
-        Dim aa As String = System.Windows.Forms.Application.StartupPath
 
-        Dim com As String = "-U " & QuoteArgument(UserName) & " -P " & QuoteArgument(Pwd) & " -S " & QuoteArgument(Sever) & " -d " & QuoteArgument(dbName) & "  -i " & QuoteArgument(aa & "\Drarolio.sql")
+        Dim com As String = "-U " & QuoteArgument(UserName) & " -P " & QuoteArgument(Pwd) & " -S " & QuoteArgument(Sever) & " -d " & QuoteArgument(dbName) & "  -i " & QuoteArgument(System.Windows.Forms.Application.StartupPath & "\Drarolio.sql")
         Try
             ChengZhuCon.StartInfo.Arguments = com
             ChengZhuCon.Start()

@@ -2,7 +2,7 @@
 # Starts the stand-ins in the background for a local run: the SQL Server stand-in on
 # 127.0.0.1:1433 (data in ${SQL_DATA:-/tmp/dental-sqldata}) and the order-service stand-in on
 # http://127.0.0.1:8080/BradeRixService.asmx. Stop them with: bash stubs/stop.sh
-# SydeDex's 检查更新 (FrmPrint.4.cs IsUpdate) asks the update server named in its code: /etc/hosts
+# SydeDex's 检查更新 (FrmPrint.ImportExport.cs IsUpdate) asks the update server named in its code: /etc/hosts
 # points that name at this machine, the stand-in takes the login written there, and its PrintDb
 # gets the tb_xm of Drarolio.sql.
 set -euo pipefail

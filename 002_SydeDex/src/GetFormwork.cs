@@ -650,7 +650,7 @@ namespace SydeDex
             if (pid == -2) { lostTpostion(lostSum(POrder)); }
 
             Pen drawPen = new Pen(Brushes.Black, 0.15f);
-            string topFirst = "", topSecond = "", topThird = "", topFourth = ""; String sheand = "", fan = "";
+            string topFirst = "", topSecond = "", topThird = "", topFourth = ""; String shangjia = "", xiajia = "";
             List<int> lstTop1 = new List<int>(); List<int> lsttop2 = new List<int>();
             List<int> lstTop3 = new List<int>(); List<int> lstTop4 = new List<int>();
             // Each entry is a two-digit code: the tens digit picks the quadrant (1–4) and the
@@ -673,9 +673,9 @@ namespace SydeDex
                         case 4:
                             lstTop4.Add(num % 10); break;
                         case 5:
-                            sheand = "上颌"; break;
+                            shangjia = "上颌"; break;
                         case 6:
-                            fan = "下颌"; break;
+                            xiajia = "下颌"; break;
                         default:
                             break;
                     }
@@ -699,7 +699,7 @@ namespace SydeDex
                 o.DrawLine(drawPen, x, y - h - 0.5f, x, y + h - 0.5f);
                 o.DrawLine(drawPen, x - h * 4f, y, x + h * 5f, y);
             }
-            String dink = "/";  //需要打印/
+            String lostMark = "/";  //需要打印/
             Pen drawnLine = new Pen(Brushes.Black, 0.4f);
             if (topFirst != "" && topFirst != null)
             {
@@ -742,14 +742,14 @@ namespace SydeDex
                 {
                     for (int i = 0; i < firstlost.Count; i++)
                     {
-                        topFirst = topFirst.Replace(firstlost[i], dink);
+                        topFirst = topFirst.Replace(firstlost[i], lostMark);
                     }
                     o.DrawString(topFirst, toothFont, Brushes.Black, x - topFirst.Length * h * 0.6f, y - h - 0.3f);
                 }
             }
-            if ((topSecond != "" && topSecond != null) || sheand != "")
+            if ((topSecond != "" && topSecond != null) || shangjia != "")
             {
-                o.DrawString(topSecond + sheand, toothFont, Brushes.Black, x + 1, y - h - 0.3f);
+                o.DrawString(topSecond + shangjia, toothFont, Brushes.Black, x + 1, y - h - 0.3f);
                 string[] allbridge = bridge(POrder);
                 for (int i = 0; i < allbridge.Length; i++)
                 {
@@ -771,14 +771,14 @@ namespace SydeDex
                 {
                     for (int i = 0; i < secondlost.Count; i++)
                     {
-                        topSecond = topSecond.Replace(secondlost[i], dink);
+                        topSecond = topSecond.Replace(secondlost[i], lostMark);
                     }
                     o.DrawString(topSecond, toothFont, Brushes.Black, x + 1, y - h - 0.3f);
                 }
             }
-            if ((topThird != "" && topThird != null) || fan != "")
+            if ((topThird != "" && topThird != null) || xiajia != "")
             {
-                o.DrawString(topThird + fan, toothFont, Brushes.Black, x + 1, y + 0.5f);
+                o.DrawString(topThird + xiajia, toothFont, Brushes.Black, x + 1, y + 0.5f);
                 string[] allbridge = bridge(POrder);
                 for (int i = 0; i < allbridge.Length; i++)
                 {
@@ -808,7 +808,7 @@ namespace SydeDex
                 {
                     for (int i = 0; i < thirdlost.Count; i++)
                     {
-                        topThird = topThird.Replace(thirdlost[i], dink);
+                        topThird = topThird.Replace(thirdlost[i], lostMark);
                     }
                     o.DrawString(topThird, toothFont, Brushes.Black, x + 1, y + 0.5f);
                 }
@@ -837,7 +837,7 @@ namespace SydeDex
                 {
                     for (int i = 0; i < fourthlost.Count; i++)
                     {
-                        topFourth = topFourth.Replace(fourthlost[i], dink);
+                        topFourth = topFourth.Replace(fourthlost[i], lostMark);
                     }
                     o.DrawString(topFourth, toothFont, Brushes.Black, x - topFourth.Length * h * 0.5f, y + 0.5f);
                 }
@@ -1020,11 +1020,11 @@ namespace SydeDex
         /// </summary>
         private String[] lostSum(PrintOrderModel POrder)
         {
-            // False stays true until the first product with a non-null Lost list, whose entries
+            // isFirst stays true until the first product with a non-null Lost list, whose entries
             // are copied whole. Later entries are removed and re-added, so a tooth missing in
             // several products appears once. For example, A {16} and B {16,26} give {16,26}. A
             // null Product returns null, which lostTpostion accepts.
-            bool False = true;
+            bool isFirst = true;
             if (POrder.Product != null)
             {
                 List<String> LostSum = new List<String>(); List<Product> Testop = new List<Product>(POrder.Product);
@@ -1032,7 +1032,7 @@ namespace SydeDex
                 {
                     if (Testop[0].Lost != null)
                     {
-                        if (False == true) { False = false; LostSum.AddRange(Testop[0].Lost); }//切记AddRange(Testop[0].Lost) 不能直接将第一个对象赋给LostSum.Add(Testop[0].Lost)
+                        if (isFirst == true) { isFirst = false; LostSum.AddRange(Testop[0].Lost); }//切记AddRange(Testop[0].Lost) 不能直接将第一个对象赋给LostSum.Add(Testop[0].Lost)
                         for (int i = 0; i < Testop[0].Lost.Length; i++)
                         {
                             LostSum.Remove(Testop[0].Lost[i]);

@@ -533,10 +533,9 @@ namespace SydeDex
              string hh ;
           foreach (Control C in panel.Controls)//判断活动平面内的控件
              {
-                 int temp = C.Top;
                  // Controls are matched by "Top*Left" against linename. Only the first matching
                  // Label is copied.
-                 hh = temp.ToString() + "*" + C.Left.ToString();
+                 hh = C.Top.ToString() + "*" + C.Left.ToString();
                  if (hh == linename && (C.GetType().Name == "Label"))
                  {
                      Label l = li((Label)C);

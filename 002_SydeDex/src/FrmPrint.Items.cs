@@ -177,8 +177,7 @@ namespace SydeDex
         /// </summary>
         private void 添加水平直线ToolStripMenuItem_Click(object sender, EventArgs e)
         {
-            Label Label = (Label)Addpanel("", 2, "");
-            panel.Controls.Add(Label);
+            panel.Controls.Add(Addpanel("", 2, ""));
         }
         /// <summary>
         /// 直线移动
@@ -231,8 +230,7 @@ namespace SydeDex
         private void peL_MouseDown(object sender, MouseEventArgs e)
         {
             Label lab = (Label)sender;
-            int Yname = lab.Top;
-            linename = Yname + "*" + lab.Left;
+            linename = lab.Top + "*" + lab.Left;
 
             pb.WireControl(lab);
             // Lines and pictures have no font, so the font controls are disabled while one is
@@ -249,8 +247,7 @@ namespace SydeDex
         private void pbE_MouseDown(object sender, MouseEventArgs e)
         {
             PictureBox pb = (PictureBox)sender;
-            int Yname = pb.Top;
-            linename = Yname + "*" + pb.Left;
+            linename = pb.Top + "*" + pb.Left;
 
             // The parameter shadows the field, so this.pb is needed to reach the resize helper.
             this.pb.WireControl(pb);
@@ -299,8 +296,7 @@ namespace SydeDex
         /// </summary>
         private void 添加矩形ToolStripMenuItem_Click(object sender, EventArgs e)
         {
-            PictureBox pictureBox = (PictureBox)Addpanel("", 3, "矩形");
-            panel.Controls.Add(pictureBox);
+            panel.Controls.Add(Addpanel("", 3, "矩形"));
         }
         /// <summary>
         /// 设置比例
@@ -572,8 +568,7 @@ namespace SydeDex
             catch (Exception ex)
             {
                 printIndex = 0;
-                string smp = ex.Message;
-                MessageBox.Show(smp);
+                MessageBox.Show(ex.Message);
             }
 
         }

@@ -189,20 +189,17 @@ namespace SydeDex
         {
 
             // where is the condition without the keyword.
-            string sql = "select * from " + tb_name + " where " + where;
-            return sql;
+            return "select * from " + tb_name + " where " + where;
 
         }
         private string updata(string tb_name, string rowname, string where)
         {
-            string sql = "update " + tb_name + " set " + rowname + " where " + where;
-            return sql;
+            return "update " + tb_name + " set " + rowname + " where " + where;
         }
         private string insert(string tb_name, string values)
         {
             // values must carry the column list and the VALUES clause.
-            string sql = "insert into " + tb_name + " " + values + " ";
-            return sql;
+            return "insert into " + tb_name + " " + values + " ";
         }
 
         #region 动态添加限定格式 xm

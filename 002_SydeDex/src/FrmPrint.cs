@@ -881,17 +881,13 @@ namespace SydeDex
 
         public static double InterFaceWUnit(int w)//接口的像素换算
         {
-            double dool = 0;
             // Converts millimetres to pixels, scaled by MR_bl. For example, 100 mm at 96 dpi with
             // MR_bl of 1 gives 100 * 96 / 25.4 ≈ 377.95 px.
-            dool = w * MR_bl * DPI_x / 25.4;//设定取 mm为算值 不用看像素
-            return dool;
+            return w * MR_bl * DPI_x / 25.4;//设定取 mm为算值 不用看像素
         }
         public static double InterFaceHUnit(int h)//接口的像素换算
         {
-            double dool = 0;
-            dool = h * MR_bl * DPI_y / 25.4;//设定取 mm为算值 不用看像素
-            return dool;
+            return h * MR_bl * DPI_y / 25.4;//设定取 mm为算值 不用看像素
         }
         /// <summary>
         /// MM换算像素

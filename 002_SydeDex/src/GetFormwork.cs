@@ -633,8 +633,7 @@ namespace SydeDex
             {
                 newFontStyle = newFontStyle | FontStyle.Regular;
             }
-            Font newFont = new Font(Gmb.FontName, Gmb.FontSize, newFontStyle);
-            return newFont;
+            return new Font(Gmb.FontName, Gmb.FontSize, newFontStyle);
         }
         /// <summary>
         /// 打印牙位图
@@ -921,8 +920,7 @@ namespace SydeDex
             int str = (number - 1) / 8;
             int modder = number % 8;
             if (modder == 0) modder = 8;//等于0表示8
-            int lk = str;
-            switch (lk)
+            switch (str)
             {
                 case 0: result = 9 - modder + 10; break;
                 case 1: result = modder + 20; break;
@@ -1041,8 +1039,7 @@ namespace SydeDex
                     }
                     Testop.RemoveAt(0);//从集合移走这个元素
                 }
-                String[] getlostSum = LostSum.ToArray();
-                return getlostSum;
+                return LostSum.ToArray();
             }
             return null;
         }

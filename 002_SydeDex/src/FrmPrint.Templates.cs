@@ -44,7 +44,7 @@ namespace SydeDex
             getMbid();
             string mb;
             // The isnull defaults mean no field comes back as DBNull. This covers templates
-            // created with only a name at 590.
+            // created with only a name.
             mb = "select Isnull(RowPicth,0) RowPicth,isnull(timelx,'') timelx,Isnull(PrintCross,0) PrintCross" +
                 ",isnull(mblx,0) mblx,isnull(howmanytoothkind,0) howmanytoothkind,isnull(printdirection,0) printdirection,isnull(priceLX,'实价') priceLX";
             mb += ",isnull(sendTimeStyle,0) sendTimeStyle from tb_mb where mbid='" + mbid + "'";
@@ -326,10 +326,10 @@ namespace SydeDex
                         w = Convert.ToSingle(InterFaceWUnit(Convert.ToInt32(Convert.ToSingle(style[i][8]))));
                         lb[i].Size = new System.Drawing.Size(Convert.ToInt32(w), Convert.ToInt32(h));
 
-                        // Setting these boxes fires txb_crossH/W_TextChanged, and cboCode at 281
+                        // Setting these boxes fires txb_crossH/W_TextChanged, and cboCode
                         // fires cboCode_SelectedIndexChanged. Those handlers act on every barcode
                         // already on the panel, so earlier barcodes take this row's size and type.
-                        // This label is added only at 295, so they do not touch it.
+                        // This label is added only afterwards, so they do not touch it.
                         txb_crossH.Text = style[i][9];
                         txb_crossW.Text = style[i][8];
                         // For barcode rows, ztid (column 1) holds the barcode type. It is used

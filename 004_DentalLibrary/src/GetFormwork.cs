@@ -214,10 +214,10 @@ namespace DentalLibrary
                           Qrcode.QRCodeScale = Convert.ToInt16(dr_v_erweima["xmsizew"]);
                           Image img;
                           string str = "";
-                          ClassAddControl lasscc_text = new ClassAddControl();
+                          ClassAddControl addControl = new ClassAddControl();
                           // The QR payload is built from the order's MID by UrlEwm, not from
                           // OrderId.
-                          str = lasscc_text.UrlEwm(POrder.MID);
+                          str = addControl.UrlEwm(POrder.MID);
                           img = Qrcode.Encode(str);
                           Gmb.gpi.DrawImage(img, ewmX, ewmY);
 

@@ -1574,9 +1574,9 @@ namespace DentalLibrary
             string toothdownstandby = "";
             string toothdown = "";
             List<int> toothupnum = new List<int>();
-            List<int> toothdownnum = new List<int>();
-            List<int> toothdownnumst = new List<int>();
             List<int> toothupnumst = new List<int>();
+            List<int> toothdownnumst = new List<int>();
+            List<int> toothdownnum = new List<int>();
             string Towertop = "";
             string Towerdown = "";
             for (int i = 0; i < tops.Length; i++)
@@ -1586,7 +1586,7 @@ namespace DentalLibrary
                     int aa = Convert.ToInt32(tops[i]);
                     // Each position is a two-digit code: the tens digit picks the quadrant (1–4)
                     // or a whole-jaw marker (5 or 6), and the units digit is the tooth within it.
-                    // Example: 23 adds 3 to toothdownnum, and 41 adds 1 to toothupnumst.
+                    // Example: 23 adds 3 to toothupnumst, and 41 adds 1 to toothdownnum.
                     // Non-numeric text throws here and is caught by the caller's per-row handler.
                     switch (aa / 10)
                     {
@@ -1594,7 +1594,7 @@ namespace DentalLibrary
                             toothupnum.Add(aa % 10);
                             break;
                         case 2:
-                            toothdownnum.Add(aa % 10);
+                            toothupnumst.Add(aa % 10);
                             break;
                         // Tens digit 3 goes to the list rendered left to right under the chart,
                         // and tens digit 4 to the list rendered right to left. This mirrors how 1
@@ -1603,7 +1603,7 @@ namespace DentalLibrary
                             toothdownnumst.Add(aa % 10);
                             break;
                         case 4:
-                            toothupnumst.Add(aa % 10);
+                            toothdownnum.Add(aa % 10);
                             break;
                         case 5:
                             Towertop = "上颌";
@@ -1620,9 +1620,9 @@ namespace DentalLibrary
             // rows (2 and 3) low to high, so teeth read outward from the centre cross. Example:
             // {3,1,2} becomes "321" on the left and "123" on the right.
             toothup = toothposition(toothupnum);
-            toothupstandby = ToothpositionST(toothdownnum);
+            toothupstandby = ToothpositionST(toothupnumst);
             toothdownstandby = ToothpositionST(toothdownnumst);
-            toothdown = toothposition(toothupnumst);
+            toothdown = toothposition(toothdownnum);
             bool ISPrintcross = false;
             float fontsizeH = toothFont.GetHeight(g);
             #region 打印是否打印十字线到前台//*

@@ -2294,20 +2294,20 @@ namespace DentalLibrary
             // The subtotal always shows two decimals when it is whole. Example: 300 -> "300.00".
             // An empty sum throws in Convert.ToSingle. A value like 12.5 stays "12.5".
             float total = Convert.ToSingle(SumPriceOrRPrice(mid, toothkind));
-            string city = Convert.ToString(total);
-            string[] point = city.Split(Convert.ToChar("."));
+            string subtotal = Convert.ToString(total);
+            string[] point = subtotal.Split(Convert.ToChar("."));
             if (point.Length < 2)
             {
-                city = city + ".00";
+                subtotal = subtotal + ".00";
             }
-            return city;
+            return subtotal;
         }
         //合计方法
         private string hj(int id)
         {
             string princelx = "实价";
             string Tbsql = "select * from tb_mb where mbid='" + MBid + "'";
-            string sql = "0";
+            string total = "0";
             SqlDataReader Tbreader = classsql.gettable(Tbsql);
             if (Tbreader.HasRows)
             {
@@ -2328,7 +2328,7 @@ namespace DentalLibrary
                     PriceReader.Read();
                     if (Convert.ToString(PriceReader[0]).Trim() != "")
                     {
-                        sql = PriceReader[0].ToString();
+                        total = PriceReader[0].ToString();
                     }
                 }
                 PriceReader.Close();
@@ -2344,7 +2344,7 @@ namespace DentalLibrary
                     PriceReader.Read();
                     if (Convert.ToString(PriceReader[0]).Trim() != "")
                     {
-                        sql = PriceReader[0].ToString();
+                        total = PriceReader[0].ToString();
                     }
                 }
                 PriceReader.Close();
@@ -2354,7 +2354,7 @@ namespace DentalLibrary
             Tbreader.Close();
             Tbreader.Dispose();
             classsql.con_close();
-            return sql;
+            return total;
         }
         //返回牙位排序数组
         private string[] toothSUM(List<string> sum)

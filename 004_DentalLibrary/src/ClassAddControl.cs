@@ -260,7 +260,7 @@ namespace DentalLibrary
             if (reader.HasRows)
             {
                 reader.Read();
-                int kouqian = 0;
+                int printDirection = 0;
                 // Template sizes are stored in millimetres, while PaperSize takes hundredths of an
                 // inch. Example: 210 mm / 25.4 × 100 = 826.77, which rounds to 827, +1 gives 828.
                 int W = System.Convert.ToInt32((System.Convert.ToSingle(reader["zsizew"]) / 25.4) * 100) + 1; //得到mbsizeww
@@ -271,11 +271,11 @@ namespace DentalLibrary
                 {
                     MBlx = System.Convert.ToInt16(dt.Rows[0]["mblx"]);
                     sendTimeStyle = System.Convert.ToInt16(dt.Rows[0]["sendtimestyle"]);
-                    kouqian = System.Convert.ToInt16(dt.Rows[0]["PrintDirection"]);
+                    printDirection = System.Convert.ToInt16(dt.Rows[0]["PrintDirection"]);
                 }
                 // With PrintDirection 1 the custom size is not applied, and the printer's default
                 // paper is used in landscape.
-                if (kouqian == 1)
+                if (printDirection == 1)
                 {
                     MyPrintD.DefaultPageSettings.Landscape = true;//横向打印
                 }

@@ -100,21 +100,21 @@ namespace DentalLibrary.current
             String[] baseArr = baseStr.Split(sign);
             String[] beCheckedArr = beCheckedStr.Split(sign);
 
-            bool issexist = true;
+            bool isMissing = true;
             String newStr = "";
 
             for (int i = 0; i < baseArr.Length; i++) 
             {
-                issexist = true;
+                isMissing = true;
                 for (int j = 0; j < beCheckedArr.Length; j++) 
                 {
                     if (beCheckedArr[j] == (baseArr[i])) 
                     {
-                        issexist = false;
+                        isMissing = false;
                         break;
                     }
                 }
-                if (issexist) 
+                if (isMissing) 
                 {
                     newStr = newStr == "" ? baseArr[i] : newStr + sign.ToString() + baseArr[i];
                 }

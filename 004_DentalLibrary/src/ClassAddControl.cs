@@ -1895,8 +1895,7 @@ namespace DentalLibrary
             lostreader.Close();
             lostreader.Dispose();
             classsql.con_close();
-            string[] lost = loststr.ToArray();
-            return lost;
+            return loststr.ToArray();
         }
         //记录缺失牙的牙位置顺序对应	
         private void lostTpostion(string[] lost)
@@ -2380,8 +2379,7 @@ namespace DentalLibrary
                     sum.Remove(oldsum);
                 }
             }
-            string[] bbb = aaa.ToArray();
-            return bbb;
+            return aaa.ToArray();
         }
         //判断排序数组里面一个牙位出现的次数
         private int HowMany(List<string> s, string o)
@@ -2845,8 +2843,7 @@ namespace DentalLibrary
             // The result is the raw ProductSet code. "0", "1" and "3" are layout modes, and a
             // value beginning with "2" carries a row width.
             string sql = "select isnull(ProductSet,0) from tb_mb where MBID=" + mbid;
-            string result = classsql.GetFirst(sql);
-            return result;
+            return classsql.GetFirst(sql);
         }
         //查询订单不能维护的小分类
         private List<string> NotInCard(int Mid)

@@ -76,8 +76,7 @@ namespace DentalLibrary
             getcon();
             SqlCommand MY_com = MY_con.CreateCommand();
             MY_com.CommandText = SQLstr;
-            SqlDataReader SQL_red = MY_com.ExecuteReader();
-            return SQL_red;
+            return MY_com.ExecuteReader();
 
         }
 

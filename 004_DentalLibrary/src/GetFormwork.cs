@@ -953,8 +953,7 @@ namespace DentalLibrary
             { Style |= FontStyle.Bold; }
             if (Gmb.Bold != "True" && Gmb.Underline == "True")
             { Style |= FontStyle.Underline; }
-            Font _font = new Font(Gmb.FontName, Gmb.FontSize, Style);
-            return _font;
+            return new Font(Gmb.FontName, Gmb.FontSize, Style);
         }
         /// <summary>
         /// 画出一个牙齿
@@ -1286,8 +1285,7 @@ namespace DentalLibrary
         /// </summary>
         private string[] lost(int i, PrintOrderModel POrder)
         {
-            string[] lost = POrder.Product[i].Lost;
-            return lost;
+            return POrder.Product[i].Lost;
         }
         /// <summary>
         /// 将失败的牙位转换成7，7的形式
@@ -1318,8 +1316,7 @@ namespace DentalLibrary
         /// </summary>
         private string[] bridge(PrintOrderModel POrder)
         {
-            string[] bri = POrder.Bridge;
-            return bri;
+            return POrder.Bridge;
         }
         /// <summary>
         /// 将下排牙齿翻转
@@ -1481,8 +1478,7 @@ namespace DentalLibrary
                     }
                     ps.RemoveAt(0);
                 }
-                string[] s = strs.ToArray();
-                return s;
+                return strs.ToArray();
             }
             else
                 return null;

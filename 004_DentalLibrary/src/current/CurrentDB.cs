@@ -317,8 +317,7 @@ namespace DentalLibrary.current
             }
             // Only the first result table is returned; Tables[0] throws when the query produces no
             // result set.
-            DataTable dt = ds.Tables[0];
-            return dt;
+            return ds.Tables[0];
         }
 
     }

@@ -313,7 +313,7 @@ namespace DentalLibrary
                 DataSet ds = new DataSet();
                 int dpi = System.Convert.ToInt32(e.Graphics.DpiY);//获取打印页面的dpi                
                 //设置条形码属性
-                bar.EncodedType = (BarcodeLib.TYPE)(System.Convert.ToInt16(BarcodeLib.TYPE.CODE128));
+                bar.EncodedType = BarcodeLib.TYPE.CODE128;
                 string sql = "select Isnull(rowpicth,0) from tb_mb where mbid='" + MBid.ToString() + "'";
                 SqlDataReader reader = classsql.gettable(sql);
                 if (reader.HasRows)
@@ -533,7 +533,7 @@ namespace DentalLibrary
                         // QR version is at least 5. The template width sets the version, and the
                         // height sets the module scale.
                         qrenCoder.QRCodeVersion = Convert.ToInt16(w) <= 5 ? 5 : (int)w;        // 会影响二维宽度
-                        qrenCoder.QRCodeScale = (int)Convert.ToInt16(h);                      // 二维码边长像素数
+                        qrenCoder.QRCodeScale = Convert.ToInt16(h);                      // 二维码边长像素数
                         string url = "";
                         // The QR payload combines the configured CapQRCode prefix, the facture
                         // number and an epoch-second stamp of the order's input date.
@@ -1671,8 +1671,8 @@ namespace DentalLibrary
                     string[] tps = bs.Split(Convert.ToChar(","));
                     int tpStart = 0;
                     int tpEnd = 0;
-                    tpStart = Convert.ToInt32(britooth(tps[0]));
-                    tpEnd = Convert.ToInt32(britooth(tps[1]));
+                    tpStart = britooth(tps[0]);
+                    tpEnd = britooth(tps[1]);
                     // This covers bridges whose end lies in 11..18, which is the upper-left row.
                     // Both ends are looked up by their units digit in the already rendered string,
                     // and a bridge is drawn only when both digits are present.
@@ -1725,8 +1725,8 @@ namespace DentalLibrary
                     string[] tps = bs.Split(Convert.ToChar(","));
                     int tpStart = 0;
                     int tpEnd = 0;
-                    tpStart = Convert.ToInt32(britooth(tps[0]));
-                    tpEnd = Convert.ToInt32(britooth(tps[1]));
+                    tpStart = britooth(tps[0]);
+                    tpEnd = britooth(tps[1]);
                     // This covers bridges with both ends in the 21..28 range. tpStart > 18 also
                     // excludes the crossing case handled above.
                     if (tpStart > 18 && tpEnd <= 28)
@@ -1757,8 +1757,8 @@ namespace DentalLibrary
                     string[] tps = bs.Split(Convert.ToChar(","));
                     int tpStart = 0;
                     int tpEnd = 0;
-                    tpStart = Convert.ToInt32(britooth(tps[0]));
-                    tpEnd = Convert.ToInt32(britooth(tps[1]));
+                    tpStart = britooth(tps[0]);
+                    tpEnd = britooth(tps[1]);
                     if (tpStart > 28 && tpEnd <= 38)
                     {
                         int sindex = toothdownstandby.IndexOf(Convert.ToString(tpStart % 10));
@@ -1799,8 +1799,8 @@ namespace DentalLibrary
                     string[] tps = bs.Split(Convert.ToChar(","));
                     int tpStart = 0;
                     int tpEnd = 0;
-                    tpStart = Convert.ToInt32(britooth(tps[0]));
-                    tpEnd = Convert.ToInt32(britooth(tps[1]));
+                    tpStart = britooth(tps[0]);
+                    tpEnd = britooth(tps[1]);
                     if (tpStart > 38 && tpEnd <= 48)
                     {
                         int sindex = toothdown.IndexOf(Convert.ToString(tpStart % 10));

@@ -207,12 +207,12 @@ namespace DentalLibrary
                     {
                         if (str == "")
                         {
-                            str += Convert.ToString(dt.Rows[i]["TPosition"].ToString());
+                            str += dt.Rows[i]["TPosition"].ToString();
 
                         }
                         else
                         {
-                            str = str + "," + Convert.ToString(dt.Rows[i]["TPosition"].ToString());
+                            str = str + "," + dt.Rows[i]["TPosition"].ToString();
                         }
                     }
                 }
@@ -220,12 +220,12 @@ namespace DentalLibrary
                 {
                     if (str == "")
                     {
-                        str += Convert.ToString(dt.Rows[i]["TPosition"].ToString());
+                        str += dt.Rows[i]["TPosition"].ToString();
 
                     }
                     else
                     {
-                        str = str + "," + Convert.ToString(dt.Rows[i]["TPosition"].ToString());
+                        str = str + "," + dt.Rows[i]["TPosition"].ToString();
                     }
                 }
                 str1 = dt.Rows[i]["ToothKind"].ToString();

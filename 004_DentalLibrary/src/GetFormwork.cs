@@ -551,7 +551,7 @@ namespace DentalLibrary
 
 
                         string[] values1 = { POrder.OrderId, POrder.Hospital, POrder.Doctor, POrder.Patient, POrder.AcceptDate, POrder.Sendtime, POrder.Remark, POrder.District, POrder.Sendman, POrder.BoxNo, POrder.CustomNum, POrder.PrintdateTime, POrder.Operators, POrder.AllCount, POrder.DXprice, POrder.PlanDateTime, POrder.FinishDateTime, POrder.Annex, POrder.PatientAge, POrder.DRemark, POrder.OrderType, POrder.TryType, POrder.HAddress, POrder.Htel, POrder.HRemark, POrder.Instruction, POrder.HospotalNum, POrder.ModleNum, POrder.PayKind, POrder.CompanyNo, POrder.OrderNo };
-                        string OrderAdd = Convert.ToString(values1[index]);
+                        string OrderAdd = values1[index];
                         switch (index)
                         {
                             // Remark-type fields (备注, 随单附件, 医生备注, 医院备注, 设计要求) are drawn into a
@@ -672,7 +672,7 @@ namespace DentalLibrary
 
                     // Same field order as information.
                     string[] values1 = { POrder.OrderId, POrder.Hospital, POrder.Doctor, POrder.Patient, POrder.AcceptDate,POrder.Sendtime, POrder.Remark, POrder.District, POrder.Sendman, POrder.BoxNo, POrder.CustomNum, POrder.PrintdateTime, POrder.Operators, POrder.AllCount, POrder.DXprice, POrder.PlanDateTime, POrder.FinishDateTime, POrder.Annex, POrder.PatientAge, POrder.DRemark, POrder.OrderType, POrder.TryType, POrder.HAddress, POrder.Htel, POrder.HRemark, POrder.Instruction, POrder.HospotalNum, POrder.ModleNum, POrder.PayKind, POrder.CompanyNo, POrder.OrderNo };
-                    string OrderAdd = Convert.ToString(values1[index]);
+                    string OrderAdd = values1[index];
                     Gmb.gpi.DrawString(OrderAdd, font_, Brushes.Black, TYX, TYY);
                 }
                 else

@@ -231,37 +231,37 @@ namespace PickBoxTest
                     case 0:
                         // The left edge can move right only to two pixels short of the starting
                         // right edge. Example: startl 100, startw 60 and e.X 70 give left 158.
-                        left = (startl + e.X < startl + startw - 2) ? startl + e.X : startl + startw - 2;
-                        top = (startt + e.Y < startt + starth - 2) ? startt + e.Y : startt + starth - 2;
+                        left = (startl + e.X < startl + startw - MIN_SIZE) ? startl + e.X : startl + startw - MIN_SIZE;
+                        top = (startt + e.Y < startt + starth - MIN_SIZE) ? startt + e.Y : startt + starth - MIN_SIZE;
                         width = startl + startw - left;
                         height = startt + starth - top;
                         break;
                     case 1:
-                        top = (startt + e.Y < startt + starth - 2) ? startt + e.Y : startt + starth - 2;
+                        top = (startt + e.Y < startt + starth - MIN_SIZE) ? startt + e.Y : startt + starth - MIN_SIZE;
                         height = startt + starth - top;
                         break;
                     case 2:
-                        width = (startw + e.X > 2) ? startw + e.X : 2;
-                        top = (startt + e.Y < startt + starth - 2) ? startt + e.Y : startt + starth - 2;
+                        width = (startw + e.X > MIN_SIZE) ? startw + e.X : MIN_SIZE;
+                        top = (startt + e.Y < startt + starth - MIN_SIZE) ? startt + e.Y : startt + starth - MIN_SIZE;
                         height = startt + starth - top;
                         break;
                     case 3:
-                        width = (startw + e.X > 2) ? startw + e.X : 2;
+                        width = (startw + e.X > MIN_SIZE) ? startw + e.X : MIN_SIZE;
                         break;
                     case 4:
-                        width = (startw + e.X > 2) ? startw + e.X : 2;
-                        height = (starth + e.Y > 2) ? starth + e.Y : 2;
+                        width = (startw + e.X > MIN_SIZE) ? startw + e.X : MIN_SIZE;
+                        height = (starth + e.Y > MIN_SIZE) ? starth + e.Y : MIN_SIZE;
                         break;
                     case 5:
-                        height = (starth + e.Y > 2) ? starth + e.Y : 2;
+                        height = (starth + e.Y > MIN_SIZE) ? starth + e.Y : MIN_SIZE;
                         break;
                     case 6:
-                        left = (startl + e.X < startl + startw - 2) ? startl + e.X : startl + startw - 2;
+                        left = (startl + e.X < startl + startw - MIN_SIZE) ? startl + e.X : startl + startw - MIN_SIZE;
                         width = startl + startw - left;
-                        height = (starth + e.Y > 2) ? starth + e.Y : 2;
+                        height = (starth + e.Y > MIN_SIZE) ? starth + e.Y : MIN_SIZE;
                         break;
                     case 7:
-                        left = (startl + e.X < startl + startw - 2) ? startl + e.X : startl + startw - 2;
+                        left = (startl + e.X < startl + startw - MIN_SIZE) ? startl + e.X : startl + startw - MIN_SIZE;
                         width = startl + startw - left;
                         break;
                 }

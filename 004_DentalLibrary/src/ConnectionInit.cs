@@ -78,7 +78,6 @@ namespace DentalLibrary
          * */
         public ConnectionInit()
         {
-            conString = conString;
             // In this constructor conString keeps its field initializer value.
             con = new SqlConnection();
             cmd = new SqlCommand();
